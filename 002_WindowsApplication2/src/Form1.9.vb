@@ -1,0 +1,292 @@
+Imports System.BitConverter
+Imports Microsoft.VisualBasic
+Imports Microsoft.VisualBasic.FileIO
+
+Partial Public Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Dim dependx() As Object
+    Dim dependxcount As Object
+    Dim dependcount As Object
+
+    Dim ige As Object
+    Dim tagcount1 As Object
+    Dim boo3 As Object
+
+    Friend WithEvents recursive As System.Windows.Forms.CheckBox
+
+    'Button from within program to save data from one meta
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        If Len(offset.Text) > 0 Then
+            Dim op As Object
+            op = ""
+            Dim size = Val(metasize.Text)
+
+            Dim offs As Object
+            ' The offset box is read as hex; Convert.ToInt64 throws on text that is not hex.
+            offs = Convert.ToInt64(offset.Text, 16)
+            Dim ids As Object
+            ids = ident.Text
+            Dim k As Object
+            k = 0
+
+            Dim taginst As Object
+            taginst = this.tag(ige)
+
+
+            Dim l As Object
+            Dim aretags As Object
+            Dim recursiv As Object
+            Dim tagno As Object
+            Dim ids2 As Object
+            Dim tagnoname As Object
+            Dim tagnooffset As Object
+            Dim tagnoident As Object
+            Dim size2 As Object
+            Dim tagnoinst As Object
+            Dim something As Object
+            Dim filename As Object
+            Dim tagnofilename As Object
+            Dim searchforward As Object
+            Dim depened As Object
+            recursiv = 0
+            If recursive.Checked = True Then
+                recursiv = 1
+            End If
+            aretags = 0
+
+            ' Sound, bitmap and model codes apply only to version "0500" maps, and mod2 only to
+            ' "6102". Weapons, bipeds and vehicles share code 6.
+            If map.version = "0500" And taginst = "snd!" Then
+                aretags = 1
+            End If
+            If map.version = "0500" And taginst = "bitm" Then
+                aretags = 2
+            End If
+            If map.version = "0500" And taginst = "mode" Then
+                aretags = 3
+            End If
+            If taginst = "sbsp" Then
+                aretags = 4
+            End If
+            If map.version = "6102" And taginst = "mod2" Then
+                aretags = 5
+            End If
+            If taginst = "weap" Then
+                aretags = 6
+            End If
+            If taginst = "bipd" Then
+                aretags = 6
+            End If
+            If taginst = "vehi" Then
+                aretags = 6
+            End If
+
+            filename = this.name(ige)
+
+
+            ' Backslashes become dots so the item path fits in one file name. The last character
+            ' is not examined.
+            For searchforward = 1 To Len(filename) - 1
+                If Mid(filename, searchforward, 1) = "\" Then
+                    Mid(filename, searchforward, 1) = "."
+                End If
+            Next searchforward
+            ' A "weap" item named "a\b" is offered as "(weap) - a.b".
+            filename = "(" + taginst + ") - " + filename
+
+            boo3.filename = filename
+            ' Cancel leaves before the cursor changes or anything is written.
+            If boo3.showdialog = Windows.Forms.DialogResult.Cancel Then
+                Exit Sub
+            End If
+            op = boo3.filename
+
+            Cursor = Cursors.WaitCursor
+            'Saves main tag (the one you selected)
+            savemeta(offs, size, aretags, op, ids)
+            If recursiv = 1 Then
+                ' Both lists hold indexes 0 to 500.
+                Dim dependfilename(500) '501 elements
+                Dim dependoffset(500)
+                Dim current As Object
+                Dim print As Object
+                current = 0
+                ' Slot 0 is seeded with the selected meta so the first pass scans its references.
+                ' dependfilename holds sizes, not names.
+                dependoffset(0) = offs
+                dependfilename(0) = size
+                Do
+                    ' For bounds are fixed when the pass starts, so entries added at index current
+                    ' during a pass are read on the next pass of the Do.
+                    For l = 0 To current
+                        offs = dependoffset(l)
+                        print = dependfilename(l)
+                        'scans dependant tags
+                        metaloader(offs, print)
+                        checkreflexives(offs, print)
+                        checkdepend(print)
+                        checkloneids(print)
+                        ListBox1.Items.Clear()
+                        checkdepend(print)
+
+                        'adds up all dependant tag sizes and tagids
+                        For depened = 0 To dependcount - 1
+                            Dim part(3) As Byte
+                            Dim parthex(3)
+                            Dim partm
+                            ' The four bytes at offsets 12 to 15 past each reference form its
+                            ' ident, read in stored order and written as uppercase hex. Bytes E1,
+                            ' 2, 0, 5 give "E1020005".
+                            part(0) = metaload(depend(depened) + 12)
+                            part(1) = metaload(depend(depened) + 13)
+                            part(2) = metaload(depend(depened) + 14)
+                            part(3) = metaload(depend(depened) + 15)
+                            parthex(0) = Hex(part(0))
+                            parthex(1) = Hex(part(1))
+                            parthex(2) = Hex(part(2))
+                            parthex(3) = Hex(part(3))
+                            Dim gg
+                            For gg = 0 To 3
+                                ' Hex drops leading zeros, so each byte is padded to two digits to
+                                ' match the ident text in the index.
+                                If Len(parthex(gg)) < 2 Then parthex(gg) = "0" + parthex(gg)
+                            Next gg
+                            partm = parthex(0) + parthex(1) + parthex(2) + parthex(3)
+
+                            k = 0
+                            For tagno = 0 To tagcount1 - 1
+                                ids2 = Me.this.ident(tagno)
+                                If ids2 = partm Then
+                                    k = tagno
+                                    Exit For
+                                End If
+                            Next tagno
+                            ' k stays 0 when no ident matches, so the item at index 0 is never
+                            ' saved as a linked item.
+                            If k > 0 Then
+                                tagnoinst = Me.this.tag(k)
+                                tagnoname = Me.this.name(k)
+                                tagnooffset = Me.this.offset(k)
+                                tagnoident = Me.this.ident(k)
+                                size2 = Me.this.size(k)
+                                something = "(" & tagnoinst & ") - " & tagnoname
+                                ' No dialog is shown for linked items; the name assigned here is
+                                ' read straight back and used as the save path.
+                                boo3.filename = something
+                                tagnofilename = boo3.filename
+                                ' Linked items only get codes 1 to 3, with no map version check,
+                                ' unlike the selected item.
+                                aretags = 0
+                                If tagnoinst = "snd!" Then
+                                    aretags = 1
+                                End If
+                                If tagnoinst = "bitm" Then
+                                    aretags = 2
+                                End If
+                                If tagnoinst = "mode" Then
+                                    aretags = 3
+                                End If
+                                savemeta(tagnooffset, size2, aretags, tagnofilename, tagnoident)
+                                'adds up a list of all the dependant tags' offsets and sizes for main meta looping
+                                dependfilename(current) = size2
+                                dependoffset(current) = tagnooffset
+
+                                current = current + 1
+
+                            End If
+
+                        Next depened
+                    Next l
+
+                Loop While current <> 0
+
+            End If
+            MsgBox("Done")
+
+
+            Cursor = Cursors.Default
+        Else
+            MsgBox("Pick something to save.")
+        End If
+
+    End Sub
+    'Old function to scan for every possible dependancy (pre refinement)
+    Public Function dependxcounter()
+        dependxcount = 0
+        Dim part(3)
+        Dim partm
+        Dim checkdependxcount
+        Dim checkdependx
+        Dim checkdependfinal
+
+        ' Walks the meta in 4-byte words, using the size typed in the box.
+        For checkdependx = 0 To Val(metasize.Text) / 4 - 1
+            part(0) = Chr(metaload(checkdependx * 4))
+            part(1) = Chr(metaload(checkdependx * 4 + 1))
+            part(2) = Chr(metaload(checkdependx * 4 + 2))
+            part(3) = Chr(metaload(checkdependx * 4 + 3))
+            ' The bytes are reversed to form the four-character class name, so bytes a, b, c, d
+            ' give "dcba".
+            partm = part(3) + part(2) + part(1) + part(0)
+            ' FindString matches by prefix, ignoring case, and returns -1 when nothing matches.
+            If tagtype1.FindString(partm) >= 0 Then
+                dependx(dependxcount) = checkdependx * 4
+
+                Dim part2(3)
+                Dim partm2
+
+                part2(0) = Hex(metaload(checkdependx * 4 + 12))
+                part2(1) = Hex(metaload(checkdependx * 4 + 13))
+                part2(2) = Hex(metaload(checkdependx * 4 + 14))
+                part2(3) = Hex(metaload(checkdependx * 4 + 15))
+
+                Dim gg
+                For gg = 0 To 3
+                    If Len(part2(gg)) < 2 Then part2(gg) = "0" + part2(gg)
+                Next gg
+                partm2 = part2(0) + part2(1) + part2(2) + part2(3)
+                Dim checkdepend2
+                checkdepend2 = 0
+
+                ' An all-FF ident marks a nulled reference.
+                If partm2 = "FFFFFFFF" Then
+                    checkdepend2 = -1
+
+                Else
+
+                    ' No early exit, so when several entries share the ident, the last one wins.
+                    For checkdependfinal = 0 To tagcount1 - 1
+                        Dim finaltest
+                        finaltest = this.ident(checkdependfinal)
+                        If partm2 = finaltest Then
+                            checkdepend2 = checkdependfinal
+                        End If
+
+                    Next checkdependfinal
+                End If
+
+                Dim finalwrite
+                finalwrite = ""
+                ' Index 0 doubles as "not found", so a match on the first entry is labelled
+                ' unknown.
+                If checkdepend2 > 0 Then
+                    finalwrite = this.name(checkdepend2)
+                End If
+                If checkdepend2 = 0 Then
+                    finalwrite = "Unknown Dependancy"
+                End If
+                If checkdepend2 = -1 Then
+                    finalwrite = "Nulled Out"
+                End If
+                finalwrite = partm + " - " + finalwrite
+
+                dependxcount = dependxcount + 1
+            End If
+        Next checkdependx
+        dependx(dependxcount) = checkdependxcount
+        dependxcount = dependxcount + 1
+
+    End Function
+
+End Class
