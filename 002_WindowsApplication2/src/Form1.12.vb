@@ -9,7 +9,7 @@ Partial Public Class Form1
 
     Public listboxchange
 
-    Private Sub ListBox1_SelectedIndexChanged_2(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ListBox1_SelectedIndexChanged_2(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
         ' Refill only while listboxchange is 0, so code that sets it can change the list without
         ' repopulating the drop-downs.
         If listboxchange = 0 Then listbox2change()
@@ -67,7 +67,7 @@ Partial Public Class Form1
         End If
     End Function
 
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         swapper()
         ' The bytes are patched in memory before metaload is written.
         swapsave()
@@ -202,7 +202,7 @@ Partial Public Class Form1
         End If
     End Function
 
-    Private Sub tagtypex_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub tagtypex_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tagtypex.SelectedIndexChanged
         Dim temp1, j
         temp1 = tagtypex.Items(tagtypex.SelectedIndex)
         tagtypex2.Items.Clear()
@@ -216,7 +216,7 @@ Partial Public Class Form1
         tagtypex2.Items.Add("Nulled Out")
     End Sub
 
-    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
         If boo2.showdialog = Windows.Forms.DialogResult.Cancel Then Exit Sub
         Dim xx
         xx = boo3.filename
@@ -224,7 +224,7 @@ Partial Public Class Form1
         loadmap()
     End Sub
 
-    Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
         End
     End Sub
 

@@ -3,7 +3,7 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' Almost every variable is Object, so arithmetic and comparisons are late bound.
         ' Counters such as count, count2 and mapp are used before being set and start as
         ' Nothing, which late binding treats as 0.

@@ -6,7 +6,7 @@ Partial Public Class Form1
     ''' Writes the selected tag types and the typed name offset into entry ige of the tag table,
     ''' then writes the padded name at the address held in that entry.
     ''' </summary>
-    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         Dim temname() As Byte
         Dim tagnameoffset, temnew As Object
         Dim count = 0

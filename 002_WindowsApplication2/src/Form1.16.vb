@@ -218,7 +218,7 @@ Partial Public Class Form1
         MsgBox("Done")
     End Sub
 
-    Private Sub MenuItem5_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MenuItem5_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
         f2 = New Form2
         f2.Show()
     End Sub

@@ -26,9 +26,10 @@ Partial Public Class Form1
     Friend WithEvents offset As System.Windows.Forms.TextBox
     Friend WithEvents ident As System.Windows.Forms.TextBox
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'TagTypes array (tag type, tag name)
+        ReDim tagtypes(78, 1)
         tagtypes(0, 0) = "actr"
         ' Rows run in case-insensitive alphabetical order of the code, which is why "DeLa" sits
         ' between "deca" and "devc". An ordinal, case-sensitive sort would place it elsewhere.
@@ -210,6 +211,20 @@ Partial Public Class Form1
         ReDim this.ident(10000)
         ReDim this.size(10000)
         ReDim this.fulltag(10000)
+        ReDim identxx(3)
+        ReDim reflex(10000)
+        ReDim reflex2(10000)
+        ReDim depend(10000)
+        ReDim dependname(10000)
+        ReDim dependtag(10000)
+        ReDim loneid(10000)
+        ReDim loneidname(10000)
+        ReDim loneidtag(10000)
+        ' loadmap and TreeView1_AfterSelect take the first tagtypecount tree nodes as the types.
+        tagtypecount = UBound(tagtypes) + 1
+        ' Start with what the Options menu shows checked.
+        showdepend = MenuItem9.Checked
+        showlone = MenuItem10.Checked
 
 
         'BOOO'S

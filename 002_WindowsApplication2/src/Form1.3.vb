@@ -3,6 +3,11 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
+    ' The map's 2048-byte header, and the tag index header read from tagoffset into indexes 1 to 32.
+    Dim mapheader(2047) As Byte
+    Dim tagsize1x(32) As Byte
+    Dim startname1, lastsize As Object
+
     Public Function loadmap()
 
         'get memory ready

@@ -36,7 +36,7 @@ Inherits System.Windows.Forms.Form
     ''' Root nodes are tag types and their children are tags. Picking a tag loads its details;
     ''' picking a type node clears the fields and shrinks the form.
     ''' </summary>
-    Private Sub TreeView1_AfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeView1_AfterSelect(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterSelect
         ' Until a map is loaded, selections are ignored.
         If loaded = 0 Then Exit Sub
         Dim z, x, i, ax, az, aa, hexmagic, ab, w, b

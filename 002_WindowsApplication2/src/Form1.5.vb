@@ -107,4 +107,35 @@ Partial Public Class Form1
         FileClose(mhandle2)
         rawdata.Text = snd.rawsize
     End Function '124 size
+    ''' <summary>
+    ''' Fills bitmap the way sounddata fills snd, from the 48-byte records that run from the
+    ''' target of the second reflexive to the meta's end. A record is the tag's own when bytes
+    ''' 32-35 equal identxx; bytes 24-27 hold its raw offset and 28-31 its size.
+    ''' </summary>
+    Function bitmapdata(ByVal size) As Object
+        Dim bitmdataoff, y, off, data3, lastsz As Object
+        bitmdataoff = reflex2(1)
+        data3 = (size - bitmdataoff) \ 48 'count
+        ReDim bitmap.rawoff(data3 - 1)
+        ReDim bitmap.rawoffloc(data3 - 1)
+        off = 0
+        For y = 0 To data3 - 1
+            Dim rec = (y * 48) + bitmdataoff
+            If metaload(rec + 32) = identxx(0) And metaload(rec + 33) = identxx(1) And metaload(rec + 34) = identxx(2) And metaload(rec + 35) = identxx(3) Then
+                bitmap.rawoff(off) = BitConverter.ToInt32(metaload, rec + 24)
+                bitmap.rawoffloc(off) = rec + 24
+                lastsz = BitConverter.ToInt32(metaload, rec + 28)
+                off = off + 1
+            End If
+        Next y
+        off = off - 1
+        bitmap.rawoffcount = off
+        bitmap.rawsize = bitmap.rawoff(off) - bitmap.rawoff(0) + lastsz
+        ReDim bitmap.rawdata(bitmap.rawsize - 1)
+        mhandle2 = FreeFile()
+        FileOpen(mhandle2, filename1.Text, OpenMode.Binary)
+        FileGet(mhandle2, bitmap.rawdata, bitmap.rawoff(0) + 1)
+        FileClose(mhandle2)
+        rawdata.Text = bitmap.rawsize
+    End Function
 End Class

@@ -16,7 +16,7 @@ Partial Public Class Form1
     Friend WithEvents recursive As System.Windows.Forms.CheckBox
 
     'Button from within program to save data from one meta
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         If Len(offset.Text) > 0 Then
             Dim op As Object
             op = ""
