@@ -84,6 +84,11 @@ Public Class Form1
         Shell(Application.StartupPath & "\Programs\Signing\encrypto\encrypto.exe", AppWinStyle.NormalFocus)
     End Sub
 
+    Private Sub close_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles close.Click
+        ' The field close hides Form.Close, so the form's own Close is reached through MyBase.
+        MyBase.Close()
+    End Sub
+
     Private Sub xboxLive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Shell(Application.StartupPath & "\Programs\Signing\xbl\xbl.exe", AppWinStyle.NormalFocus)
     End Sub
