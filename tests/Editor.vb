@@ -16,6 +16,11 @@ Module Editor
         Return f
     End Function
 
+    ' File > Open again on the same map.
+    Sub Reopen(f As Form1)
+        Call New Answers(f.filename1.Text).Run(Sub() f.MenuItem3.PerformClick())
+    End Sub
+
     Function TypeNode(f As Form1, cls As String) As TreeNode
         Return f.TreeView1.Nodes.Cast(Of TreeNode).First(Function(n) n.Text.StartsWith(cls & " - "))
     End Function
@@ -23,6 +28,25 @@ Module Editor
     Sub Pick(f As Form1, cls As String, name As String)
         f.TreeView1.SelectedNode = TypeNode(f, cls).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = name)
     End Sub
+
+    ' Save Meta through its button and save dialog; returns the name that the exports start with
+    ' (the dialog adds .data to the name typed).
+    Function SaveMeta(f As Form1, Optional name As String = "export") As String
+        Dim export = Path.Combine(Path.GetDirectoryName(f.filename1.Text), name)
+        Assert.Equal({"Done"}, New Answers(export).Run(Sub() f.Button3.PerformClick()).Said)
+        Return export & ".data"
+    End Function
+
+    ' Inject Meta through its button, picking the export's .data file; returns what it said.
+    Function InjectMeta(f As Form1, export As String, ParamArray answers() As Object) As List(Of String)
+        Return New Answers(New Object() {export & ".data"}.Concat(answers).ToArray()).Run(Sub() f.Button1.PerformClick()).Said
+    End Function
+
+    ' The bytes of the shown tag's meta, read from the map file.
+    Function MapBytes(f As Form1) As Byte()
+        Dim map = File.ReadAllBytes(f.filename1.Text)
+        Return map.Skip(Convert.ToInt32(f.offset.Text, 16)).Take(CInt(f.metasize.Text)).ToArray()
+    End Function
 
     Function Listed(f As Form1) As String()
         Return f.ListBox1.Items.Cast(Of Object).Select(Function(i) CStr(i)).ToArray()

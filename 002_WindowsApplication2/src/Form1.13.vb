@@ -30,7 +30,8 @@ Partial Public Class Form1
             Dim indexing() As Object
             Dim magictemp53 As Object
             Dim bytewrite15() As Byte
-            Dim answer, swam As Object
+            Dim answer As Object
+            Dim swam As Integer
             Dim identparts(3) As Object
             ' ident.Text must hold eight hex digits. identxx gets them as four bytes in the
             ' order typed, and those bytes are written straight into sound and bitmap records.
@@ -70,7 +71,8 @@ Partial Public Class Form1
             Dim magictemp22, magictemp38, magictemp23, magictemp39, injectsizeeof As Object
             Dim bw2(), bytewrite2() As Byte
             Dim injectraw9(), ahh() As Object
-            Dim mod1, numskins2, w3 As Object
+            Dim mod1 As Integer
+            Dim numskins2, w3 As Object
             Dim wha() As Object
             Dim mag, setskin, tag1 As Object
             Dim tag2() As Object
@@ -83,7 +85,8 @@ Partial Public Class Form1
             Dim bw3() As Byte
             Dim ahhc() As Object
             Dim bytewrite12() As Byte
-            Dim ahz, mod2, numskins, w4 As Object
+            Dim mod2 As Integer
+            Dim ahz, numskins, w4 As Object
             Dim zyr() As Object
             Dim mag2, setbit, tag3 As Object
             Dim tag4() As Object
@@ -93,7 +96,8 @@ Partial Public Class Form1
             Dim yerker2, strucspan, numstructs, ecount, skinoko2, qaz, qaz2 As Object
             Dim bytewrite29() As Byte
             Dim injectstrip14(), injectstrip16() As Object
-            Dim tyt2, filename1x, setvert, rrr, headdiff, goiter As Object
+            Dim filename1x As Integer
+            Dim tyt2, setvert, rrr, headdiff, goiter As Object
             Dim bytewrite67(), bytewrite68() As Byte
             Dim slowstx3 As Object
             Dim bytewrite22(), bytewrite23(), bytewrite6() As Byte
@@ -436,8 +440,8 @@ nobck:
                             If f5.CheckBox2.Checked = False Then
                                 GoTo egress
                             End If
-                            newtag = tagtypex.Text
-                            newname = tagtypex2.Text
+                            newtag = f5.tagtypex.Text
+                            newname = f5.tagtypex2.Text
                             gug = 0
                             ' If the chosen name is not found, tempcca stays empty and
                             ' tempchecker stays -1. A tag reference then gets the 0x58 fill
@@ -566,7 +570,7 @@ egress:
                             ' used, counting from zero, but 3 and 4 are used when that pointer
                             ' is the sixth one. jammy is set to 1, so this runs only once.
                             If injectraw5 = 1 And jammy = 0 Then
-                                For si = 0 To count - 1
+                                For si = 0 To CInt(count)
                                     If skinaddy(si) > skinsource(0) Then
                                         If si = 5 Then
                                             iddd = si

@@ -129,7 +129,7 @@ Partial Public Class Form1
             temname(ibyte - 1) = tempbyte
         Next
 
-        Dim temnamehandle
+        Dim temnamehandle As Integer
 
         temnamehandle = FreeFile()
         FileOpen(temnamehandle, filename1.Text, OpenMode.Binary, OpenAccess.Write)
@@ -146,7 +146,7 @@ Partial Public Class Form1
         loadmap()
     End Sub
 
-    Private mhandle3 As Object
+    Private mhandle3 As Integer
     Private mhandlesize3 As Object
     Private spew As Object
 

@@ -17,7 +17,8 @@ Partial Public Class Form1
     ''' </summary>
     Function injectbsp2(ByVal xoffset, ByVal xsize, ByVal xmagic)
         prog.Text = "0"
-        Dim prg, groupbuffer, groupbuffer2, cnt, sizehex, FindTagActions As Object
+        Dim prg As Integer
+        Dim groupbuffer, groupbuffer2, cnt, sizehex, FindTagActions As Object
         Dim oldside, nowside, strside, bytecnt, newbsp, datapart As Object
         Dim newsize() As Object
         Dim datbuff(xsize - 1), datbuff3() As Byte
@@ -148,7 +149,8 @@ Partial Public Class Form1
     ''' </summary>
     Sub fixraw()
         Dim adjustment As Object = Val(prog.Text)
-        Dim cnt, cnt2, cpy, datax, fix, grp As Object
+        Dim cnt, cnt2, datax, fix As Object
+        Dim cpy, grp As Integer
 
         Dim newsize(), newsize2() As Object
         For cnt = 0 To map.tagcount - 1 Step 1
