@@ -61,4 +61,35 @@ Public Class EditorTests
             calc.Close()
         End Using
     End Sub
+
+    <Fact>
+    Sub CloseEmptiesTheWindow()
+        Using f = Open("xbox.map")
+            Pick(f, "weap", "weapons\pistol\pistol")
+            f.MenuItem12.PerformClick()
+            Assert.Equal("Xinject", f.Text)
+            Assert.Empty(f.TreeView1.Nodes)
+            Assert.Empty(Listed(f))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub WithoutShowDependenciesNoDependencyIsListed()
+        Using f = Open("xbox.map")
+            f.MenuItem9.PerformClick()
+            f.MenuItem10.PerformClick()
+            Pick(f, "weap", "weapons\pistol\pistol")
+            Assert.Equal({" 0. Lone ID - weap - weapons\rifle\rifle", " 1. Lone ID - Unknown Lone ID"}, Listed(f))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub AboutOpensTheAboutWindow()
+        Using f = Open("xbox.map")
+            f.MenuItem5.PerformClick()
+            Assert.True(f2.Visible)
+            Assert.Equal("About", f2.Text)
+            f2.Close()
+        End Using
+    End Sub
 End Class

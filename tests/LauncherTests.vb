@@ -15,7 +15,6 @@ Public Class LauncherTests
             Threading.Thread.Sleep(100)
             waited += 100
         Loop
-        Process.Start("pkill", "-f Programs/halo/hht/hht.exe").WaitForExit()
         Assert.Equal("hht.exe", File.ReadAllText(log).Trim())
     End Sub
 

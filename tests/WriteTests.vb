@@ -43,6 +43,14 @@ Public Class WriteTests
     End Sub
 
     <Fact>
+    Sub SaveMetaExportsACEModelsVertexData()
+        Using f = Open("ce.map")
+            Pick(f, "mod2", "weapons\pistol\pistol")
+            Assert.Equal(Enumerable.Repeat(CByte(&HF1), 176).Concat(Enumerable.Repeat(CByte(&HF0), 132)), File.ReadAllBytes(SaveMeta(f) & ".vdat"))
+        End Using
+    End Sub
+
+    <Fact>
     Sub SaveMetaWithNothingShownAsksForATag()
         Using f = Open("xbox.map")
             Assert.Equal({"Pick something to save."}, New Answers().Run(Sub() f.Button3.PerformClick()).Said)

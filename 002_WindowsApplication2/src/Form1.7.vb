@@ -254,7 +254,7 @@ Partial Public Class Form1
             Exit Function
         End If
 
-        FileGet(file2, mod2.rawdatav, vertices(0) + 1)
+        FileGet(file2, mod2.rawdatav, vertices(massivecount - 1) + 1)
 
         FileClose(file2)
 

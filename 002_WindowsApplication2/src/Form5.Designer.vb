@@ -67,6 +67,7 @@ Partial Class Form5
         '
         Me.Button1.BackColor = System.Drawing.Color.LightGray
         Me.Button1.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.Button1.Font = New System.Drawing.Font("Arial", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.Button1.Location = New System.Drawing.Point(316, 50)
         Me.Button1.Name = "Button1"
         Me.Button1.Size = New System.Drawing.Size(56, 20)
