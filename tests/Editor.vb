@@ -48,6 +48,14 @@ Module Editor
         Return map.Skip(Convert.ToInt32(f.offset.Text, 16)).Take(CInt(f.metasize.Text)).ToArray()
     End Function
 
+    ' Writes bytes into the map at a position in the shown tag's meta.
+    Sub Poke(f As Form1, at As Integer, ParamArray data() As Byte)
+        Using map = File.OpenWrite(f.filename1.Text)
+            map.Position = Convert.ToInt64(f.offset.Text, 16) + at
+            map.Write(data, 0, data.Length)
+        End Using
+    End Sub
+
     Function Listed(f As Form1) As String()
         Return f.ListBox1.Items.Cast(Of Object).Select(Function(i) CStr(i)).ToArray()
     End Function

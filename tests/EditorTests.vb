@@ -58,7 +58,24 @@ Public Class EditorTests
             Assert.Equal("140", calc.result.Text)
             calc.Button5.PerformClick()
             Assert.Equal("40010080", calc.n1.Text)
+            calc.n1.Text = "4G"
+            Assert.Equal({"Invalid hex number", "Invalid hex number"}, New Answers().Run(
+                Sub()
+                    calc.Button3.PerformClick()
+                    calc.Button1.PerformClick()
+                End Sub).Said)
             calc.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Sub AClassNameAtTheEndOfAMetaIsNoDependency()
+        Using f = Open("xbox.map")
+            Pick(f, "weap", "weapons\pistol\pistol")
+            Poke(f, &H138, Text.Encoding.ASCII.GetBytes("paew"))
+            Pick(f, "weap", "weapons\rifle\rifle")
+            Pick(f, "weap", "weapons\pistol\pistol")
+            Assert.Equal(5, Listed(f).Length)
         End Using
     End Sub
 

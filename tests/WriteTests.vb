@@ -31,6 +31,28 @@ Public Class WriteTests
     End Sub
 
     <Fact>
+    Sub SaveMetaExportsOnlyTheSoundsOwnRawData()
+        Using f = Open("xbox.map")
+            Pick(f, "snd!", "sound\weapons\pistol\fire")
+            Poke(f, &HEC + 52, &HE1, &H7A, 0, 6)
+            Pick(f, "snd!", "sound\weapons\rifle\fire")
+            Pick(f, "snd!", "sound\weapons\pistol\fire")
+            Assert.Equal(Enumerable.Repeat(CByte(&H65), &H1C0), File.ReadAllBytes(SaveMeta(f) & ".rdat"))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub SaveMetaOfLinkedItemsSavesEachOnceInTheChosenFolder()
+        Using f = Open("xbox.map")
+            Pick(f, "weap", "weapons\pistol\pistol")
+            f.recursive.Checked = True
+            Dim folder = Path.GetDirectoryName(SaveMeta(f))
+            Assert.Equal({"(bitm) - weapons.pistol.bitmaps.pistol.data", "(mode) - weapons.pistol.pistol.data", "(snd!) - sound.weapons.pistol.fire.data", "export.data.data"},
+                         Directory.GetFiles(folder, "*.data").Select(Function(p) Path.GetFileName(p)).OrderBy(Function(n) n, StringComparer.Ordinal))
+        End Using
+    End Sub
+
+    <Fact>
     Sub SaveMetaExportsAModelsIndexAndVertexData()
         Using f = Open("xbox.map")
             Pick(f, "mode", "weapons\pistol\pistol")
@@ -65,6 +87,16 @@ Public Class WriteTests
             f.tagtypex2.SelectedItem = "weapons\rifle\bitmaps\rifle"
             f.Button4.PerformClick()
             Assert.Equal(" 1. Dependency - bitm - weapons\rifle\bitmaps\rifle", f.ListBox1.Items(1))
+            ' the first tag of the map, and a new type with no name picked yet
+            f.ListBox1.SelectedIndex = 0
+            f.tagtypex.SelectedItem = "scnr"
+            f.tagtypex2.SelectedItem = "levels\test\testmap"
+            f.Button4.PerformClick()
+            Assert.Equal("E1740000", BitConverter.ToString(MapBytes(f), &H1C, 4).Replace("-", ""))
+            f.ListBox1.SelectedIndex = 2
+            f.tagtypex.SelectedItem = "bitm"
+            f.Button4.PerformClick()
+            Assert.Equal(" 2. Dependency - snd! - sound\weapons\pistol\fire", f.ListBox1.Items(2))
             Pick(f, "weap", "weapons\rifle\rifle")
             Pick(f, "weap", "weapons\pistol\pistol")
             Assert.Equal({" 1. Dependency - bitm - weapons\rifle\bitmaps\rifle", " 3. Dependency - bitm - weapons\pistol\bitmaps\pistol"}, {Listed(f)(1), Listed(f)(3)})

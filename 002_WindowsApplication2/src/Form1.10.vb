@@ -67,6 +67,11 @@ Partial Public Class Form1
             checkloneids(xsize)
         End If
 
+        ' Binary mode opens without truncating, so the outputs of an earlier export to this name
+        ' go first; less data written over one would keep its old tail.
+        For Each ext In New String() {".data", ".datx", ".idat", ".vdat", ".inti", ".intv", ".rdat"}
+            File.Delete(shut + ext)
+        Next
         Dim xtextfile As New FileStream(shut + ".txt", FileMode.Create)
         Dim outreport As New StreamWriter(xtextfile)
         Dim reportline = ""
@@ -371,7 +376,7 @@ Partial Public Class Form1
 
             Next tagcounter2
 
-            Dim writedata(tempoffset6) As Byte
+            Dim writedata(tempoffset6 - 1) As Byte
             ReDim tagblock(tagcounter2local * 12 - 1)
 
             'File for input
@@ -384,8 +389,7 @@ Partial Public Class Form1
                 Exit Function
             End If
             ' Both reads start at the last entry's offset, which is the lowest when the
-            ' offsets descend. writedata is tempoffset6 + 1 bytes long, because the upper
-            ' bound is inclusive.
+            ' offsets descend. writedata is tempoffset6 bytes long.
             FileGet(tempstore, writedata, varoffset2(tagcounter2local - 1) + 1)
             FileGet(tempstore, tagblock, outputline1(tagcounter2local - 1) + 1)
             FileClose(tempstore)
@@ -460,8 +464,6 @@ Partial Public Class Form1
 
             'write bits here
             Dim bincount = FreeFile()
-            ' Binary mode opens without truncating, so writing less data over an existing file
-            ' keeps its old tail.
             FileOpen(bincount, shut + ".idat", OpenMode.Binary, OpenAccess.Write)
             FilePut(bincount, writedata, 1)
             FileClose(bincount)

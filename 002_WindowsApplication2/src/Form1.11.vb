@@ -191,14 +191,15 @@ Partial Public Class Form1
                 If bitmapasked = 6 Then injectbitmap = 1
             End If
             If typename = "mode" Then
-                ' When the target is not "mode", answering No aborts. Yes goes on to the raw
-                ' data question.
+                ' When the target is not "mode", answering No aborts and Yes injects the meta
+                ' only. Only a "mode" target is asked the raw data question.
                 If magicdata <> "mode" Then
                     modeltypeasked = MsgBox("You can only inject model raw data into another model's." & vbLf & "Do you want to inject the meta only?", 4, "Inject Meta Only?")
                     If modeltypeasked <> 6 Then Exit Sub
+                Else
+                    awnser2 = MsgBox("Do you want to inject the model raw data?", 4, "Inject Raw Data?")
+                    If awnser2 = 6 Then injectmodel = 1
                 End If
-                awnser2 = MsgBox("Do you want to inject the model raw data?", 4, "Inject Raw Data?")
-                If awnser2 = 6 Then injectmodel = 1
             End If
 
             'offset calcuator
@@ -236,7 +237,7 @@ Partial Public Class Form1
             modeltypeoffset = 0
 
             'rebase the pointers of the meta
-            For loopcounter = 0 To mhandlesize2 / 4 - 1
+            For loopcounter = 1 To mhandlesize2 / 4 - 1
                 ' A word counts as a pointer only when its top byte (the fourth, as the value
                 ' is little-endian) is 0x80 or 0x81 and the word before it has its three upper
                 ' bytes zero and a nonzero low byte. That pairing keeps a lone 0x80 or 0x81
@@ -412,17 +413,19 @@ Partial Public Class Form1
                         Next loopcmm3
                         ' The raw offset at +72 is read little-endian.
                         graigsum = tosum(3) & tosum(2) & tosum(1) & tosum(0)
-                        finalsize(loopcounter2) = Convert.ToInt64(graigsum, 16)
+                        finalsize(address2) = Convert.ToInt64(graigsum, 16)
                         address2 = address2 + 1
                         ' sizedif adds up consecutive differences, so it equals this entry's
                         ' old raw offset minus the first entry's. Each entry moves to templast
                         ' plus that distance, which keeps the spacing. For example, old
                         ' offsets 0x5000 and 0x5800 with templast 0x1000000 become 0x1000000
                         ' and 0x1000800.
-                        If loopcounter2 > 0 Then sizedif = sizedif + (finalsize(loopcounter2) - finalsize(loopcounter2 - 1)) Else sizedif = 0
+                        If address2 > 1 Then sizedif = sizedif + (finalsize(address2 - 1) - finalsize(address2 - 2)) Else sizedif = 0
                         temp4 = sizedif + templast
                         temp5 = Hex(temp4)
-                        If Len(temp5) < 8 Then temp5 = "0" & temp5
+                        Do While Len(temp5) < 8
+                            temp5 = "0" & temp5
+                        Loop
                         ReDim graiga(3)
                         graiga(0) = Mid(temp5, 7, 2)
                         graiga(1) = Mid(temp5, 5, 2)
@@ -438,8 +441,8 @@ Partial Public Class Form1
                         mhandledata2(loopcounter2 * 124 + size1 + 74) = bleh(2)
                         mhandledata2(loopcounter2 * 124 + size1 + 75) = bleh(3)
                         ReDim TAVC(2)
-                        TAVC(0) = Hex(mhandledata2(size1 + 64))
-                        TAVC(1) = Hex(mhandledata2(size1 + 65))
+                        TAVC(0) = Hex(mhandledata2(loopcounter2 * 124 + size1 + 64))
+                        TAVC(1) = Hex(mhandledata2(loopcounter2 * 124 + size1 + 65))
                         If Len(TAVC(0)) < 2 Then TAVC(0) = "0" & TAVC(0)
                         TAVC1 = TAVC(1) & TAVC(0)
                         lastsize = Convert.ToInt64(TAVC1, 16)
@@ -462,7 +465,9 @@ Partial Public Class Form1
                 ' 0x1000000 plus 0x2000 bytes gives 0x1002000, written after the data itself.
                 lastsizef = templast + mhandlesize3
                 lastsizef2 = Hex(lastsizef)
-                If Len(lastsizef2) < 8 Then lastsizef2 = "0" & lastsizef2
+                Do While Len(lastsizef2) < 8
+                    lastsizef2 = "0" & lastsizef2
+                Loop
                 ReDim graiga2(3)
                 graiga2(0) = Mid(lastsizef2, 7, 2)
                 graiga2(1) = Mid(lastsizef2, 5, 2)
@@ -539,14 +544,16 @@ Partial Public Class Form1
                             If Len(tosum2(loopcmm5)) < 2 Then tosum2(loopcmm5) = "0" & tosum2(loopcmm5)
                         Next loopcmm5
                         graigsum2 = tosum2(3) & tosum2(2) & tosum2(1) & tosum2(0)
-                        finalsize2(loopcounter3) = Convert.ToInt64(graigsum2, 16)
+                        finalsize2(address3) = Convert.ToInt64(graigsum2, 16)
                         address3 = address3 + 1
                         ' Same rule as for sound: each entry moves to templast2 plus its
                         ' distance from the first entry's old raw offset.
-                        If loopcounter3 > 0 Then sizedif2 = sizedif2 + (finalsize2(loopcounter3) - finalsize2(loopcounter3 - 1)) Else sizedif2 = 0
+                        If address3 > 1 Then sizedif2 = sizedif2 + (finalsize2(address3 - 1) - finalsize2(address3 - 2)) Else sizedif2 = 0
                         temp6 = sizedif2 + templast2
                         temp7 = Hex(temp6)
-                        If Len(temp7) < 8 Then temp7 = "0" & temp7
+                        Do While Len(temp7) < 8
+                            temp7 = "0" & temp7
+                        Loop
                         ReDim graiga3(3)
                         graiga3(0) = Mid(temp7, 7, 2)
                         graiga3(1) = Mid(temp7, 5, 2)
@@ -590,7 +597,9 @@ Partial Public Class Form1
                 ' templast2.
                 lastsizef3 = templast2 + mhandlesize3
                 lastsizef4 = Hex(lastsizef3)
-                If Len(lastsizef4) < 8 Then lastsizef4 = "0" & lastsizef4
+                Do While Len(lastsizef4) < 8
+                    lastsizef4 = "0" & lastsizef4
+                Loop
                 ReDim graiga4(3)
                 graiga4(0) = Mid(lastsizef4, 7, 2)
                 graiga4(1) = Mid(lastsizef4, 5, 2)
@@ -677,7 +686,7 @@ Partial Public Class Form1
                         sourceindexsize = sourceindexsize + indexsizediff
                     End If
                 Next sizeloop
-                ReDim sourceindexdata(sourceindexsize)
+                ReDim sourceindexdata(sourceindexsize - 1)
                 ihandle = FreeFile()
                 FileOpen(ihandle, structuresize, OpenMode.Binary)
                 isize = LOF(ihandle)
@@ -744,7 +753,7 @@ Partial Public Class Form1
                 ' The target entry is read at its full size from metasize.Text.
                 ReDim targetmeta(metasizeval - 1)
                 If targetsize = 0 Then
-                    FileClose(mhandle2)
+                    FileClose(targethandle)
                     MsgBox("Empty file")
                     Exit Sub
                 End If
@@ -752,7 +761,7 @@ Partial Public Class Form1
                 FileClose(targethandle)
                 ReDim targetpointerlocations(5000)
                 ReDim targetpointervalues(5000)
-                For loopcounter = 0 To metasizeval / 4 - 1
+                For loopcounter = 1 To metasizeval / 4 - 1
                     If (Hex(targetmeta(loopcounter * 4 + 3)) = "80" Or Hex(targetmeta(loopcounter * 4 + 3)) = "81") AndAlso (targetmeta(loopcounter * 4 - 1) = 0 And targetmeta(loopcounter * 4 - 2) = 0 And targetmeta(loopcounter * 4 - 3) = 0 And targetmeta(loopcounter * 4 - 4) > 0) Then
                         caloffset(0) = Hex(targetmeta(loopcounter * 4 + 3))
                         caloffset(1) = Hex(targetmeta(loopcounter * 4 + 2))
@@ -1005,7 +1014,7 @@ Partial Public Class Form1
                     caloffset(1) = Val("&H" & Mid(indexoffsetstring, 5, 2))
                     caloffset(2) = Val("&H" & Mid(indexoffsetstring, 3, 2))
                     caloffset(3) = Val("&H" & Mid(indexoffsetstring, 1, 2))
-                    If structloop2 < targetstructcount - 1 Then
+                    If structloop2 < targetstructcount Then
                         targetstructblock(structloop2 * 12 + 4) = caloffset(0)
                         targetstructblock(structloop2 * 12 + 5) = caloffset(1)
                         targetstructblock(structloop2 * 12 + 6) = caloffset(2)
@@ -1035,7 +1044,7 @@ Partial Public Class Form1
                     MsgBox("Empty file")
                     Exit Sub
                 End If
-                FileGet(ihandle, targetstructblock2, targetstructcount - 1 + 1)
+                FileGet(ihandle, targetstructblock2, targetstructpointers(targetstructcount - 1) + 1)
                 FileClose(ihandle)
                 ReDim vertexoffsetvalues(sourcestructcount - 1)
                 offsetsum = 0
@@ -1064,7 +1073,7 @@ Partial Public Class Form1
                     caloffset(1) = Convert.ToInt64(Mid(vertexoffsethex, 5, 2), 16)
                     caloffset(2) = Convert.ToInt64(Mid(vertexoffsethex, 3, 2), 16)
                     caloffset(3) = Convert.ToInt64(Mid(vertexoffsethex, 1, 2), 16)
-                    If structloop3 < targetstructcount - 1 Then
+                    If structloop3 < targetstructcount Then
                         targetstructblock2(structloop3 * 12 + 4) = caloffset(0)
                         targetstructblock2(structloop3 * 12 + 5) = caloffset(1)
                         targetstructblock2(structloop3 * 12 + 6) = caloffset(2)

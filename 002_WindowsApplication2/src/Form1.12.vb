@@ -74,6 +74,8 @@ Partial Public Class Form1
     End Sub
 
     Function swapsave()
+        Dim addrez
+        addrez = Convert.ToInt64(offset.Text, 16)
         mhandle3 = FreeFile()
         FileOpen(mhandle3, filename1.Text, OpenMode.Binary, OpenAccess.Default, OpenShare.Default)
         mhandlesize3 = LOF(mhandle3)
@@ -82,8 +84,6 @@ Partial Public Class Form1
             MsgBox("Empty file")
             Exit Function
         End If
-        Dim addrez
-        addrez = Convert.ToInt64(offset.Text, 16)
         ' FilePut positions are 1-based, so the hex offset gets + 1. The offset must fit in an
         ' Int32.
         FilePut(mhandle3, metaload, CInt(addrez) + 1)
@@ -124,6 +124,8 @@ Partial Public Class Form1
 
                 'fill for srcblock and offset for metaloader
                 newsrc = tagtypex.Items(tagtypex.SelectedIndex)
+                ' A new type empties the name choice; with no name picked there is nothing to swap.
+                If tagtypex2.SelectedIndex < 0 Then Exit Function
                 newoff = tagtypex2.Items(tagtypex2.SelectedIndex)
 
                 'get meta for srcblock for identifier swap
@@ -137,10 +139,9 @@ Partial Public Class Form1
                         End If
                     End If
                 Next
-                ' "Nulled Out" matches no entry, so metaoff stays Empty and becomes "FFFFFFFF". An
-                ' entry found at index 0 is treated the same way.
-                If metaoff = 0 Then ident2 = "FFFFFFFF"
-                If metaoff > 0 Then
+                ' "Nulled Out" matches no entry, so metaoff stays Nothing and becomes "FFFFFFFF".
+                If IsNothing(metaoff) Then ident2 = "FFFFFFFF"
+                If Not IsNothing(metaoff) Then
                     ident2 = this.ident(metaoff)
                 End If
                 metasize2 = this.size(metaoff)

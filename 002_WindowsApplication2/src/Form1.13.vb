@@ -288,12 +288,14 @@ Partial Public Class Form1
                 End If
             End If
             If magicm = "mode" Then
-                ' Choosing No jumps past the raw data question, which leaves injectraw5 at 0.
+                ' Into another class, No ends the injection and Yes jumps past the raw data
+                ' question, which leaves injectraw5 at 0.
                 If currentid <> "mode" Then
                     injectraw6 = MsgBox("You can only inject model raw data into another model's." & vbLf & "Do you want to inject the meta only?", MsgBoxStyle.YesNo, "Inject Meta Only?")
                     If injectraw6 <> 6 Then
-                        GoTo nobck
+                        Exit Sub
                     End If
+                    GoTo nobck
                 End If
                 injectraw8 = MsgBox("Do you want to inject the model raw data?", MsgBoxStyle.YesNo, "Inject Raw Data?")
                 If injectraw8 = 6 Then
@@ -419,8 +421,10 @@ nobck:
                                 If bah12 = injectstrip5(t) And bah11 = injectstrip6(t) Then
                                     If injectstrip7(t) = -1 Then
                                         tempcca = "FFFFFFFF"
+                                        gug = 1
                                     Else
                                         tempcca = this.ident(injectstrip7(t))
+                                        gug = 0
                                     End If
                                     tempchecker = injectstrip7(t)
                                     GoTo egression
@@ -701,14 +705,14 @@ egress:
                         ' The raw offset at +72 is little-endian, so wha(3) holds the top
                         ' byte.
                         mag = wha(3) + wha(2) + wha(1) + wha(0)
-                        ahh(er) = Convert.ToInt64(mag, 16)
+                        ahh(numskins2) = Convert.ToInt64(mag, 16)
                         numskins2 = numskins2 + 1
 
                         ' diffskin is the distance from the first record's raw offset, so the
                         ' data keeps its layout from the new base. Example: offsets 0x1000,
                         ' 0x1400 and 0x1A00 give 0, 0x400 and 0xA00.
-                        If er > 0 Then
-                            diffskin = diffskin + (ahh(er) - ahh(er - 1))
+                        If numskins2 > 1 Then
+                            diffskin = diffskin + (ahh(numskins2 - 1) - ahh(numskins2 - 2))
                         Else
                             diffskin = 0
                         End If
@@ -742,8 +746,8 @@ egress:
                         meta((er * 124) + mapp + 74) = bytewrite8(2)
                         meta((er * 124) + mapp + 75) = bytewrite8(3)
                         ReDim wz(2)
-                        wz(0) = Hex(meta(mapp + 64))
-                        wz(1) = Hex(meta(mapp + 65))
+                        wz(0) = Hex(meta((er * 124) + mapp + 64))
+                        wz(1) = Hex(meta((er * 124) + mapp + 65))
                         If Len(wz(0)) < 2 Then
                             wz(0) = "0" & wz(0)
                         End If
@@ -876,11 +880,11 @@ egress:
                             End If
                         Next h8
                         mag2 = zyr(3) + zyr(2) + zyr(1) + zyr(0)
-                        ahhc(eb) = Convert.ToInt64(mag2, 16)
+                        ahhc(numskins) = Convert.ToInt64(mag2, 16)
                         numskins = numskins + 1
 
-                        If eb > 0 Then
-                            diffbit = diffbit + (ahhc(eb) - ahhc(eb - 1))
+                        If numskins > 1 Then
+                            diffbit = diffbit + (ahhc(numskins - 1) - ahhc(numskins - 2))
                         Else
                             diffbit = 0
                         End If
@@ -1074,9 +1078,8 @@ egress:
                     End If
                 Next nodeix
 
-                ' ReDim takes an upper bound, so this buffer is one byte longer than slowstx2.
-                ' The extra byte is read from the file and written into the map as well.
-                ReDim bytewrite67(slowstx2)
+                ' ReDim takes an upper bound, so this buffer holds exactly slowstx2 bytes.
+                ReDim bytewrite67(slowstx2 - 1)
                 ReDim bytewrite6(srcstructs * 12)
                 fnum1 = FreeFile()
                 FileOpen(fnum1, filename3t, OpenMode.Binary)
@@ -1139,7 +1142,7 @@ egress:
                 ' This is the same pointer test as for the source meta, except that the dword
                 ' before must have its top three bytes zero. Subtracting magictemp1 and waffle
                 ' makes each target relative to the destination meta.
-                For r = 0 To metasizeval / 4 - 1
+                For r = 1 To metasizeval / 4 - 1
                     If Hex(bytewrite29(r * 4 + 3)) = "40" Or Hex(bytewrite29(r * 4 + 3)) = "41" Or Hex(bytewrite29(r * 4 + 3)) = "80" Or Hex(bytewrite29(r * 4 + 3)) = "81" Then
                         If bytewrite29(r * 4 - 1) = 0 And bytewrite29(r * 4 - 2) = 0 And bytewrite29(r * 4 - 3) = 0 And bytewrite29(r * 4 - 4) > 0 Then
                             indexingx(0) = Hex(bytewrite29((r * 4) + 3))
@@ -1438,7 +1441,7 @@ egress:
                 tyt = srcstructs - 1
                 ' Table entries are filled in reverse structure order: entry 0 gets the new
                 ' index address of the last source structure, entry 1 the one before it, and
-                ' so on. Entries at or past dststructs - 1 are not written, and giparaw then
+                ' so on. Entries at or past dststructs are not written, and giparaw then
                 ' keeps its previous value.
                 For wi = 0 To srcstructs - 1
                     piglet = injectstrip14(rrr)
@@ -1446,7 +1449,7 @@ egress:
                     indexingx(1) = Val("&H" & Mid(piglet, 5, 2))
                     indexingx(2) = Val("&H" & Mid(piglet, 3, 2))
                     indexingx(3) = Val("&H" & Mid(piglet, 1, 2))
-                    If wi < dststructs - 1 Then
+                    If wi < dststructs Then
                         bytewrite22(wi * 12 + 4) = indexingx(0)
                         bytewrite22(wi * 12 + 5) = indexingx(1)
                         bytewrite22(wi * 12 + 6) = indexingx(2)
@@ -1517,7 +1520,7 @@ egress:
                     indexingx(1) = Convert.ToInt64(Mid(tag7, 5, 2), 16)
                     indexingx(2) = Convert.ToInt64(Mid(tag7, 3, 2), 16)
                     indexingx(3) = Convert.ToInt64(Mid(tag7, 1, 2), 16)
-                    If wn < dststructs - 1 Then
+                    If wn < dststructs Then
                         bytewrite24(wn * 12 + 4) = indexingx(0)
                         bytewrite24(wn * 12 + 5) = indexingx(1)
                         bytewrite24(wn * 12 + 6) = indexingx(2)

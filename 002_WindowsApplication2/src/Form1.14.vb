@@ -85,7 +85,7 @@ Partial Public Class Form1
         mhandlesize3 = LOF(mhandle3)
 
         If mhandlesize3 = 0 Then
-            FileClose(mhandle2)
+            FileClose(mhandle3)
             MsgBox("Empty file")
             Exit Sub
         End If
@@ -116,7 +116,7 @@ Partial Public Class Form1
         Dim tempstring
         tempstring = namebox.Text
         For y = 1 To z
-            tempstring = tempstring + " "
+            tempstring = tempstring + Chr(0)
         Next y
         Dim namethisxz(Len(tempstring) - 1) As Byte
         For n = 1 To Len(tempstring)

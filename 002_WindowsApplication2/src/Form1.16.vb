@@ -63,13 +63,9 @@ Partial Public Class Form1
             newbsp = 2048 + bsp.size(0)
             oldside = bytecnt - newbsp
             nowside = mhandlesize - newbsp
-            datapart = (nowside - oldside) - 1
-            ' A negative oldside means the block shrank; either way datapart is nowside less the
-            ' size change's magnitude, less one. E.g. file 100000 bytes, old block 30000, new
-            ' 31000: newbsp 32048, oldside 1000, nowside 67952, datapart 66951.
-            If oldside < 0 Then
-                datapart = ((nowside + oldside) - 1)
-            End If
+            datapart = nowside
+            ' Grown or shrunk, the whole tail behind the old block moves. E.g. file 100000 bytes,
+            ' old block 30000, new 31000: newbsp 32048, oldside 1000, datapart 67952.
             ReDim datbuff3(datapart - 1)
             mhandle = FreeFile()
             FileOpen(mhandle, filename1.Text, OpenMode.Binary, OpenAccess.Default, OpenShare.Default)

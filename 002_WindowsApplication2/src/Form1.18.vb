@@ -116,7 +116,7 @@ Partial Public Class Form1
         Dim copydata(31) As Byte
 
 
-        ' Bytes 12-24 of the .datx header become the first 13 bytes of the new index entry.
+        ' Bytes 12-23 of the .datx header become the first 12 bytes of the new index entry.
         copydata(0) = ident(12)
         copydata(1) = ident(13)
         copydata(2) = ident(14)
@@ -148,17 +148,17 @@ Partial Public Class Form1
 
         ' Mid positions assume exactly 8 hex digits; the lowest byte (digits 7-8) goes first, so
         ' the value is stored little-endian.
-        copydata(13) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 7, 2), 16))
-        copydata(14) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 5, 2), 16))
-        copydata(15) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 3, 2), 16))
-        copydata(16) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 1, 2), 16))
+        copydata(12) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 7, 2), 16))
+        copydata(13) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 5, 2), 16))
+        copydata(14) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 3, 2), 16))
+        copydata(15) = Convert.ToByte(Convert.ToInt64(Mid(lastident, 1, 2), 16))
 
 
         ' Adding the magic value turns the file offset into the form stored in the index.
         offset = this.nameoffset(map.tagcount - 1) + Convert.ToInt64(map.magic, 16)
         hmm = Hex(offset)
 
-        Do While Len(hmm) < 2
+        Do While Len(hmm) < 8
             hmm = ("0") + hmm
         Loop
 
@@ -170,7 +170,7 @@ Partial Public Class Form1
         offset = this.offset(map.tagcount - 1) + Convert.ToInt64(map.magic, 16)
         hmm = Hex(offset)
 
-        Do While Len(hmm) < 2
+        Do While Len(hmm) < 8
             hmm = ("0") + hmm
         Loop
 

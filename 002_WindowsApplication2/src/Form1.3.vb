@@ -455,7 +455,7 @@ Partial Public Class Form1
                         'loop
                         For i = 0 To bsp.count - 1
                             Dim u5(3)
-                            Dim u6 = 0
+                            Dim u6 = -1
 
                             'get bsp hash
                             u5(0) = Hex(tempbsp(i * &H20 + &H1C))
@@ -473,10 +473,12 @@ Partial Public Class Form1
                             For i2 = 0 To bsp.count - 1
                                 If bsp.ident(i2) = u4 Then u6 = i2
                             Next
-                            u5(0) = Hex(tempbsp(u6 * &H20 + &H3))
-                            u5(1) = Hex(tempbsp(u6 * &H20 + &H2))
-                            u5(2) = Hex(tempbsp(u6 * &H20 + &H1))
-                            u5(3) = Hex(tempbsp(u6 * &H20 + &H0))
+                            ' A record whose hash names no BSP of this map is skipped.
+                            If u6 < 0 Then Continue For
+                            u5(0) = Hex(tempbsp(i * &H20 + &H3))
+                            u5(1) = Hex(tempbsp(i * &H20 + &H2))
+                            u5(2) = Hex(tempbsp(i * &H20 + &H1))
+                            u5(3) = Hex(tempbsp(i * &H20 + &H0))
 
                             'fix broken hex
                             For i2 = 0 To 3
@@ -489,10 +491,10 @@ Partial Public Class Form1
                             this.offset(bsp.listloc(u6)) = bsp.offset(u6)
 
                             'get tag size
-                            u5(0) = Hex(tempbsp(u6 * &H20 + &H7))
-                            u5(1) = Hex(tempbsp(u6 * &H20 + &H6))
-                            u5(2) = Hex(tempbsp(u6 * &H20 + &H5))
-                            u5(3) = Hex(tempbsp(u6 * &H20 + &H4))
+                            u5(0) = Hex(tempbsp(i * &H20 + &H7))
+                            u5(1) = Hex(tempbsp(i * &H20 + &H6))
+                            u5(2) = Hex(tempbsp(i * &H20 + &H5))
+                            u5(3) = Hex(tempbsp(i * &H20 + &H4))
 
                             'fix broken hex
                             For i2 = 0 To 3
@@ -505,10 +507,10 @@ Partial Public Class Form1
                             this.size(bsp.listloc(u6)) = bsp.size(u6)
 
                             'get tag magic
-                            u5(0) = Hex(tempbsp(u6 * &H20 + &HB))
-                            u5(1) = Hex(tempbsp(u6 * &H20 + &HA))
-                            u5(2) = Hex(tempbsp(u6 * &H20 + &H9))
-                            u5(3) = Hex(tempbsp(u6 * &H20 + &H8))
+                            u5(0) = Hex(tempbsp(i * &H20 + &HB))
+                            u5(1) = Hex(tempbsp(i * &H20 + &HA))
+                            u5(2) = Hex(tempbsp(i * &H20 + &H9))
+                            u5(3) = Hex(tempbsp(i * &H20 + &H8))
 
                             'fix broken hex
                             For i2 = 0 To 3

@@ -126,7 +126,7 @@ Inherits System.Windows.Forms.Form
                 tagtype2.Select(tagtype2.FindString(str1), 1)
             End If
             If tagtype1.FindString(str2) >= 0 Then
-                tagtype1.Select(tagtype3.FindString(str2), 1)
+                tagtype1.Select(tagtype1.FindString(str2), 1)
             End If
             ' magicloader now holds only the third field, so the type flags below test that code
             ' alone.

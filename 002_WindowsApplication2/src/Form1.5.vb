@@ -15,7 +15,7 @@ Partial Public Class Form1
         reflexcount = 0
         Dim x, sub1(3), y, z, refoff
         For x = 1 To (sizex / 4) - 1
-            If ((x * 4) + 3) > metaload.Length Then Exit For
+            If ((x * 4) + 3) >= metaload.Length Then Exit For
             ' A candidate pointer is a little-endian word whose top byte is 40, 41, 80 or 81.
             If Hex(metaload(((x * 4) + 3))) = "40" Or Hex(metaload(((x * 4) + 3))) = "41" Or Hex(metaload(((x * 4) + 3))) = "80" Or Hex(metaload(((x * 4) + 3))) = "81" Then
                 ' The word before it must look like a nonzero count whose high byte is zero.
@@ -78,8 +78,8 @@ Partial Public Class Form1
                     If Len(sub2(z)) < 2 Then sub2(z) = "0" & sub2(z)
                 Next
                 Dim suball As Object = sub2(3) + sub2(2) + sub2(1) + sub2(0)
-                snd.rawoff(y) = Convert.ToInt64(suball, 16)
-                snd.rawoffloc(y) = (y * 124) + snddataoff + 72
+                snd.rawoff(off) = Convert.ToInt64(suball, 16)
+                snd.rawoffloc(off) = (y * 124) + snddataoff + 72
                 off = off + 1
                 sub1(0) = Hex(metaload(((y * 124) + snddataoff + 64)))
                 sub1(1) = Hex(metaload(((y * 124) + snddataoff + 65)))
@@ -90,6 +90,11 @@ Partial Public Class Form1
         Next y
         off = off - 1
         snd.rawoffcount = off
+        ' A sound with no record of its own has no raw data.
+        If off < 0 Then
+            rawdata.Text = 0
+            Exit Function
+        End If
         ' The raw block runs from the first chunk to the end of the last chunk. For example,
         ' 0x1000 to 0x3000 plus a size of 0x800 gives 0x2800.
         snd.rawsize = snd.rawoff(off) - snd.rawoff(0) + uptwo
@@ -130,6 +135,10 @@ Partial Public Class Form1
         Next y
         off = off - 1
         bitmap.rawoffcount = off
+        If off < 0 Then
+            rawdata.Text = 0
+            Exit Function
+        End If
         bitmap.rawsize = bitmap.rawoff(off) - bitmap.rawoff(0) + lastsz
         ReDim bitmap.rawdata(bitmap.rawsize - 1)
         mhandle2 = FreeFile()

@@ -228,6 +228,12 @@ Partial Public Class Form1
         ReDim handledata(l * 12 - 1)
 
 
+        ' Without a handle pointer in the last record there is no table to read.
+        If IsNothing(polyarray4(l - 1)) Then
+            MsgBox("Invalid model data")
+            Exit Function
+        End If
+
         fil = FreeFile()
 
         FileOpen(fil, filename1.Text, OpenMode.Binary)

@@ -200,7 +200,7 @@ Partial Public Class Form1
         Next
 
 
-        ReDim mod2.rawdatai(indexutil)
+        ReDim mod2.rawdatai(indexutil - 1)
         file = FreeFile()
         FileOpen(file, filename1.Text, OpenMode.Binary)
         endfile = LOF(file)
@@ -279,7 +279,7 @@ Partial Public Class Form1
 
             getfrommetatemp = mod2.startofmodel + l * 104 + offset2 + magictemp1
             getaddress = Hex(getfrommetatemp)
-            Do While Len(getaddress) < 2
+            Do While Len(getaddress) < 8
                 getaddress = "0" + getaddress
             Loop
             ' Characters 7-8 are the lowest byte and go first, which keeps the pointer

@@ -62,7 +62,7 @@ Partial Public Class Form1
             '-----end of progress bar-----
 
             Dim tag2(3)
-            If (((i * 4) + 3) > metaload.Length) Then
+            If (((i * 4) + 3) >= metaload.Length) Then
                 Exit Function
             End If
             tag2(0) = Hex(metaload((i * 4)))
@@ -154,7 +154,9 @@ Partial Public Class Form1
         'Set up progress bar stuff
         Dim ptstep = tsize / 100
         f4.Visible = True
-        For i = 0 To ((Val(tsize)) / 4) - 2
+        ' A dependency's ident sits 12 bytes past its class, so the last class read is 16 bytes
+        ' before the end.
+        For i = 0 To ((Val(tsize)) / 4) - 4
 
             '-----progress bar-----
             Dim ptemp = ((i / ptstep) * 4)
@@ -165,7 +167,7 @@ Partial Public Class Form1
             '-----end of progress bar-----
 
             Dim ztempz(3)
-            If (((i * 4) + 3) > metaload.Length) Then
+            If (((i * 4) + 3) >= metaload.Length) Then
                 Exit Function
             End If
             ztempz(0) = Chr(metaload(((i * 4))))

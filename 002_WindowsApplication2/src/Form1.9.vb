@@ -111,15 +111,16 @@ Partial Public Class Form1
                 Dim dependoffset(500)
                 Dim current As Object
                 Dim print As Object
+                Dim scanned As Object = 0
                 current = 0
                 ' Slot 0 is seeded with the selected meta so the first pass scans its references.
                 ' dependfilename holds sizes, not names.
                 dependoffset(0) = offs
                 dependfilename(0) = size
                 Do
-                    ' For bounds are fixed when the pass starts, so entries added at index current
-                    ' during a pass are read on the next pass of the Do.
-                    For l = 0 To current
+                    ' For bounds are fixed when the pass starts, so each pass scans the entries
+                    ' that the pass before added, up to index current.
+                    For l = scanned To current
                         offs = dependoffset(l)
                         print = dependfilename(l)
                         'scans dependant tags
@@ -164,15 +165,16 @@ Partial Public Class Form1
                             Next tagno
                             ' k stays 0 when no ident matches, so the item at index 0 is never
                             ' saved as a linked item.
-                            If k > 0 Then
+                            ' An item already listed is not saved or scanned again.
+                            If k > 0 AndAlso Array.IndexOf(dependoffset, Me.this.offset(k), 0, CInt(current) + 1) < 0 Then
                                 tagnoinst = Me.this.tag(k)
                                 tagnoname = Me.this.name(k)
                                 tagnooffset = Me.this.offset(k)
                                 tagnoident = Me.this.ident(k)
                                 size2 = Me.this.size(k)
-                                something = "(" & tagnoinst & ") - " & tagnoname
-                                ' No dialog is shown for linked items; the name assigned here is
-                                ' read straight back and used as the save path.
+                                something = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(op), "(" & tagnoinst & ") - " & Replace(tagnoname, "\", "."))
+                                ' No dialog is shown for linked items; they go in the chosen folder,
+                                ' named as the selected item is, and the name is read straight back.
                                 boo3.filename = something
                                 tagnofilename = boo3.filename
                                 ' Linked items only get codes 1 to 3, with no map version check,
@@ -189,8 +191,8 @@ Partial Public Class Form1
                                 End If
                                 savemeta(tagnooffset, size2, aretags, tagnofilename, tagnoident)
                                 'adds up a list of all the dependant tags' offsets and sizes for main meta looping
-                                dependfilename(current) = size2
-                                dependoffset(current) = tagnooffset
+                                dependfilename(current + 1) = size2
+                                dependoffset(current + 1) = tagnooffset
 
                                 current = current + 1
 
@@ -198,8 +200,8 @@ Partial Public Class Form1
 
                         Next depened
                     Next l
-
-                Loop While current <> 0
+                    scanned = l
+                Loop While scanned <= current
 
             End If
             MsgBox("Done")

@@ -14,19 +14,29 @@ Public Class Form7
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        ' Empty inputs are skipped; text that is not valid hex makes Convert.ToInt64 throw here.
+        ' Empty inputs are skipped; text that is not valid hex is reported.
         If Len(n1.Text) = 0 Or Len(n2.Text) = 0 Then Exit Sub
         Dim n1lng, n2lng As Object
-        n1lng = Convert.ToInt64(n1.Text, 16)
-        n2lng = Convert.ToInt64(n2.Text, 16)
+        Try
+            n1lng = Convert.ToInt64(n1.Text, 16)
+            n2lng = Convert.ToInt64(n2.Text, 16)
+        Catch
+            MsgBox("Invalid hex number")
+            Exit Sub
+        End Try
         result.Text = Hex(n1lng + n2lng)
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         If Len(n1.Text) = 0 Or Len(n2.Text) = 0 Then Exit Sub
         Dim n1lng, n2lng As Object
-        n1lng = Convert.ToInt64(n1.Text, 16)
-        n2lng = Convert.ToInt64(n2.Text, 16)
+        Try
+            n1lng = Convert.ToInt64(n1.Text, 16)
+            n2lng = Convert.ToInt64(n2.Text, 16)
+        Catch
+            MsgBox("Invalid hex number")
+            Exit Sub
+        End Try
         ' A negative difference comes back as 16 hex digits; for example 1 - 2 gives
         ' FFFFFFFFFFFFFFFF.
         result.Text = Hex(n1lng - n2lng)
