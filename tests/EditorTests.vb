@@ -69,6 +69,16 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Sub AModelWithoutItsLastVertexTablePointerIsInvalid()
+        Using f = Open("xbox.map")
+            Pick(f, "mode", "weapons\pistol\pistol")
+            Poke(f, &HD0 + 104 + 103, 0)
+            Pick(f, "mode", "weapons\rifle\rifle")
+            Assert.Equal({"Invalid model data"}, New Answers().Run(Sub() Pick(f, "mode", "weapons\pistol\pistol")).Said)
+        End Using
+    End Sub
+
+    <Fact>
     Sub AClassNameAtTheEndOfAMetaIsNoDependency()
         Using f = Open("xbox.map")
             Pick(f, "weap", "weapons\pistol\pistol")

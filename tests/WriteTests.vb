@@ -99,7 +99,7 @@ Public Class WriteTests
             Assert.Equal(" 2. Dependency - snd! - sound\weapons\pistol\fire", f.ListBox1.Items(2))
             Pick(f, "weap", "weapons\rifle\rifle")
             Pick(f, "weap", "weapons\pistol\pistol")
-            Assert.Equal({" 1. Dependency - bitm - weapons\rifle\bitmaps\rifle", " 3. Dependency - bitm - weapons\pistol\bitmaps\pistol"}, {Listed(f)(1), Listed(f)(3)})
+            Assert.Equal({" 0. Dependency - scnr - levels\test\testmap", " 1. Dependency - bitm - weapons\rifle\bitmaps\rifle", " 3. Dependency - bitm - weapons\pistol\bitmaps\pistol"}, {Listed(f)(0), Listed(f)(1), Listed(f)(3)})
         End Using
     End Sub
 

@@ -379,6 +379,12 @@ Partial Public Class Form1
             Dim writedata(tempoffset6 - 1) As Byte
             ReDim tagblock(tagcounter2local * 12 - 1)
 
+            ' Without a pointer in the last entry there is no table to read.
+            If IsNothing(outputline1(tagcounter2local - 1)) Then
+                MsgBox("Invalid model data")
+                Exit Function
+            End If
+
             'File for input
             Dim tempstore = FreeFile()
             FileOpen(tempstore, filename1.Text, OpenMode.Binary)

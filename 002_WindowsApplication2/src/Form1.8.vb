@@ -193,7 +193,7 @@ Partial Public Class Form1
                         End If
                     Next itempz
                     ztempz1 = (ctempz1(0) + ctempz1(1) + ctempz1(2) + ctempz1(3))
-                    ctag = 0
+                    ctag = -2
 
                     ' An ID of all FF bytes marks a reference that points at nothing.
                     If ztempz1 = "FFFFFFFF" Then
@@ -208,12 +208,12 @@ Partial Public Class Form1
                     Next i1
 20:
                     Dim ztemp1 = ""
-                    ' ctag stays 0 when no ident matches, and that is listed as an unknown
+                    ' ctag stays -2 when no ident matches, and that is listed as an unknown
                     ' dependency.
-                    If ctag > 0 Then
+                    If ctag >= 0 Then
                         ztemp1 = this.name(ctag)
                     End If
-                    If ctag = 0 Then
+                    If ctag = -2 Then
                         ztemp1 = "Unknown Dependency"
                     End If
                     If ctag = -1 Then

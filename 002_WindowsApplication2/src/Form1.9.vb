@@ -155,7 +155,7 @@ Partial Public Class Form1
                             Next gg
                             partm = parthex(0) + parthex(1) + parthex(2) + parthex(3)
 
-                            k = 0
+                            k = -1
                             For tagno = 0 To tagcount1 - 1
                                 ids2 = Me.this.ident(tagno)
                                 If ids2 = partm Then
@@ -163,10 +163,9 @@ Partial Public Class Form1
                                     Exit For
                                 End If
                             Next tagno
-                            ' k stays 0 when no ident matches, so the item at index 0 is never
-                            ' saved as a linked item.
-                            ' An item already listed is not saved or scanned again.
-                            If k > 0 AndAlso Array.IndexOf(dependoffset, Me.this.offset(k), 0, CInt(current) + 1) < 0 Then
+                            ' k stays -1 when no ident matches. An item already listed is not
+                            ' saved or scanned again.
+                            If k >= 0 AndAlso Array.IndexOf(dependoffset, Me.this.offset(k), 0, CInt(current) + 1) < 0 Then
                                 tagnoinst = Me.this.tag(k)
                                 tagnoname = Me.this.name(k)
                                 tagnooffset = Me.this.offset(k)
