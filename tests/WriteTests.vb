@@ -38,6 +38,12 @@ Public Class WriteTests
             Pick(f, "snd!", "sound\weapons\rifle\fire")
             Pick(f, "snd!", "sound\weapons\pistol\fire")
             Assert.Equal(Enumerable.Repeat(CByte(&H65), &H1C0), File.ReadAllBytes(SaveMeta(f) & ".rdat"))
+            ' with no record of its own it has no raw data
+            Poke(f, &HEC + 124 + 52, &HE1, &H7A, 0, 6)
+            Pick(f, "snd!", "sound\weapons\rifle\fire")
+            Pick(f, "snd!", "sound\weapons\pistol\fire")
+            Assert.Equal(0, CInt(f.rawdata.Text))
+            Assert.Empty(File.ReadAllBytes(SaveMeta(f, "none") & ".rdat"))
         End Using
     End Sub
 

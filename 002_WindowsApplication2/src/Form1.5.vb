@@ -92,6 +92,8 @@ Partial Public Class Form1
         snd.rawoffcount = off
         ' A sound with no record of its own has no raw data.
         If off < 0 Then
+            snd.rawsize = 0
+            ReDim snd.rawdata(-1)
             rawdata.Text = 0
             Exit Function
         End If
@@ -136,6 +138,8 @@ Partial Public Class Form1
         off = off - 1
         bitmap.rawoffcount = off
         If off < 0 Then
+            bitmap.rawsize = 0
+            ReDim bitmap.rawdata(-1)
             rawdata.Text = 0
             Exit Function
         End If
