@@ -2,7 +2,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Writes the exported block chosen in boo4 over the map entry at offset.Text in
+    ''' Writes the exported block chosen in OpenFileDialog2 over the map entry at offset.Text in
     ''' filename1.Text and rebases its pointers. It can also place sound or bitmap raw data at
     ''' the position held in map bytes 8-11, or model index and vertex data over the target
     ''' model's. It then zero-fills the rest of the old entry and reloads the list.
@@ -107,21 +107,21 @@ Partial Public Class Form1
             selectedmeta = Convert.ToInt64(offset.Text, 16)
             magic = Val(metasize.Text)
             magicdata = this.tag(ige)
-            boo4.filename = ""
-            nmsg = boo4.showdialog
+            OpenFileDialog2.FileName = ""
+            nmsg = OpenFileDialog2.ShowDialog
             If nmsg = Windows.Forms.DialogResult.Cancel Then Exit Sub
 
             ' Each side file shares the export's name with its last five characters swapped
             ' for a new extension, so a name like x.abcd becomes x.datx, x.rdat and so on.
-            typefilename = Mid(boo4.filename, 1, Len(boo4.filename) - 5) & ".datx"
-            structualreference = Mid(boo4.filename, 1, Len(boo4.filename) - 5) & ".rdat"
-            referencestatic = Mid(boo4.filename, 1, Len(boo4.filename) - 5) & ".intv"
-            structuresize = Mid(boo4.filename, 1, Len(boo4.filename) - 5) & ".idat"
-            vertexsize = Mid(boo4.filename, 1, Len(boo4.filename) - 5) & ".vdat"
+            typefilename = Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5) & ".datx"
+            structualreference = Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5) & ".rdat"
+            referencestatic = Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5) & ".intv"
+            structuresize = Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5) & ".idat"
+            vertexsize = Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5) & ".vdat"
 
             'check metasize
             mhandle2 = FreeFile()
-            FileOpen(mhandle2, boo4.filename, OpenMode.Binary)
+            FileOpen(mhandle2, OpenFileDialog2.FileName, OpenMode.Binary)
             mhandlesize2 = LOF(mhandle2)
             metadifference = mhandlesize2
             ' ReDim with an upper bound of -1 makes an empty array, so the zero-size check can

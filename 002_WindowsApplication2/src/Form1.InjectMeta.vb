@@ -127,26 +127,26 @@ Partial Public Class Form1
             Dim tag7, tag8 As Object
 
             'ask for the exported meta file
-            boo4.filename = ""
-            namestatus = boo4.showdialog
+            OpenFileDialog2.FileName = ""
+            namestatus = OpenFileDialog2.ShowDialog
             If namestatus = System.Windows.Forms.DialogResult.Cancel Then
                 Exit Sub
             End If
-            sourcefile = boo4.filename
+            sourcefile = OpenFileDialog2.FileName
             Me.Cursor = Cursors.WaitCursor
 
             'names of the companion files that belong to the exported meta
-            filename2v = (Mid(boo4.filename, 1, Len(boo4.filename) - 5)) & ".datx"
-            filename3v = (Mid(boo4.filename, 1, Len(boo4.filename) - 5)) & ".rdat"
-            filename4v = (Mid(boo4.filename, 1, Len(boo4.filename) - 5)) & ".inti"
-            filename2t = (Mid(boo4.filename, 1, Len(boo4.filename) - 5)) & ".intv"
-            filename3t = (Mid(boo4.filename, 1, Len(boo4.filename) - 5)) & ".idat"
-            filename4t = (Mid(boo4.filename, 1, Len(boo4.filename) - 5)) & ".vdat"
-            filename2 = (Mid(boo4.filename, 1, Len(boo4.filename) - 5)) & ".txt"
+            filename2v = (Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5)) & ".datx"
+            filename3v = (Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5)) & ".rdat"
+            filename4v = (Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5)) & ".inti"
+            filename2t = (Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5)) & ".intv"
+            filename3t = (Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5)) & ".idat"
+            filename4t = (Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5)) & ".vdat"
+            filename2 = (Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5)) & ".txt"
 
             'open and read source meta
             mhandle2 = FreeFile()
-            FileOpen(mhandle2, boo4.filename, OpenMode.Binary)
+            FileOpen(mhandle2, OpenFileDialog2.FileName, OpenMode.Binary)
             mhandlesize2 = LOF(mhandle2)
             maskinfo = mhandlesize2
             ' ReDim to -1 gives an empty array, so sizing the buffer before the zero-length

@@ -9,12 +9,6 @@ Partial Public Class Form1
     Dim mod2 As model2
 
     ''' <summary>
-    ''' Declared without a type, these are Object, and member calls on them are resolved at run
-    ''' time.
-    ''' </summary>
-    Dim boo4
-    Dim boo2
-    ''' <summary>
     ''' Column 0 holds the four-character type code and column 1 its readable name. The row index
     ''' ties the two together, so each type must sit on the same row in both blocks below.
     ''' </summary>
@@ -225,14 +219,6 @@ Partial Public Class Form1
         ' Start with what the Options menu shows checked.
         showdepend = MenuItem9.Checked
         showlone = MenuItem10.Checked
-
-
-        'BOOO'S
-        boo2 = OpenFileDialog1
-        ' These hold references to the dialog objects themselves, not copies, so settings made
-        ' through a boo variable reach the same dialog.
-        boo3 = SaveFileDialog1
-        boo4 = OpenFileDialog2
     End Sub
 
 End Class

@@ -522,7 +522,6 @@ Partial Public Class Form1
                             bsp.magic(u6) = Convert.ToInt64(u3, 16)
                         Next
                         TreeView1.Sorted = True
-                        spew = 0
                         loaded = 1
                     End If
                 End If

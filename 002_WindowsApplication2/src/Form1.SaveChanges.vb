@@ -142,12 +142,10 @@ Partial Public Class Form1
         ident.Text = ""
         namebox.Text = ""
 
-        spew = 1
         loadmap()
     End Sub
 
     Private mhandle3 As Integer
     Private mhandlesize3 As Object
-    Private spew As Object
 
 End Class

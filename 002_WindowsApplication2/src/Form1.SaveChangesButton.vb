@@ -135,7 +135,6 @@ Partial Public Class Form1
         metasize.Text = ""
         ident.Text = ""
         namebox.Text = ""
-        spew = 1
 
         loadmap()
 

@@ -11,7 +11,6 @@ Partial Public Class Form1
 
     Dim ige As Object
     Dim tagcount1 As Object
-    Dim boo3 As Object
 
     Friend WithEvents recursive As System.Windows.Forms.CheckBox
 
@@ -95,12 +94,12 @@ Partial Public Class Form1
             ' A "weap" item named "a\b" is offered as "(weap) - a.b".
             filename = "(" + taginst + ") - " + filename
 
-            boo3.filename = filename
+            SaveFileDialog1.FileName = filename
             ' Cancel leaves before the cursor changes or anything is written.
-            If boo3.showdialog = Windows.Forms.DialogResult.Cancel Then
+            If SaveFileDialog1.ShowDialog = Windows.Forms.DialogResult.Cancel Then
                 Exit Sub
             End If
-            op = boo3.filename
+            op = SaveFileDialog1.FileName
 
             Cursor = Cursors.WaitCursor
             'Saves main tag (the one you selected)
@@ -174,8 +173,8 @@ Partial Public Class Form1
                                 something = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(op), "(" & tagnoinst & ") - " & Replace(tagnoname, "\", "."))
                                 ' No dialog is shown for linked items; they go in the chosen folder,
                                 ' named as the selected item is, and the name is read straight back.
-                                boo3.filename = something
-                                tagnofilename = boo3.filename
+                                SaveFileDialog1.FileName = something
+                                tagnofilename = SaveFileDialog1.FileName
                                 ' Linked items only get codes 1 to 3, with no map version check,
                                 ' unlike the selected item.
                                 aretags = 0

@@ -186,7 +186,6 @@ Partial Public Class Form1
 
                 End If
 
-                spew = 1
                 ListBox1.SelectedIndex = posx
                 temper = ""
                 If arraycontrol = 2 * 6 + 1 Then
@@ -218,10 +217,8 @@ Partial Public Class Form1
     End Sub
 
     Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
-        If boo2.showdialog = Windows.Forms.DialogResult.Cancel Then Exit Sub
-        Dim xx
-        xx = boo3.filename
-        filename1.Text = boo2.filename
+        If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.Cancel Then Exit Sub
+        filename1.Text = OpenFileDialog1.FileName
         loadmap()
     End Sub
 

@@ -21,19 +21,19 @@ Partial Public Class Form1
         mapdirectory = ""
         mapdirectory2 = this.tag(ige)
 
-        boo4.filename = ""
-        poop = boo4.showdialog
+        OpenFileDialog2.FileName = ""
+        poop = OpenFileDialog2.ShowDialog
         If poop = DialogResult.Cancel Then
             Exit Sub
         End If
 
-        mapdirectory = boo4.filename
+        mapdirectory = OpenFileDialog2.FileName
         ' Strips the last five characters and appends ".datx", so "gun.meta" pairs with
         ' "gun.datx".
-        pathcopy = Mid(boo4.filename, 1, Len(boo4.filename) - 5) & ".datx"
+        pathcopy = Mid(OpenFileDialog2.FileName, 1, Len(OpenFileDialog2.FileName) - 5) & ".datx"
 
         mhandle2 = FreeFile()
-        FileOpen(mhandle2, boo4.filename, OpenMode.Binary)
+        FileOpen(mhandle2, OpenFileDialog2.FileName, OpenMode.Binary)
 
         mhandlesize2 = LOF(mhandle2)
 

@@ -27,10 +27,10 @@ Inherits System.Windows.Forms.Form
     Dim map As mapinfo
     Dim tagtypecount
 	Public Function openfile()
-        boo2.FileName = ""
+        OpenFileDialog1.FileName = ""
         OpenFileDialog1.ShowDialog()
-        If boo2.FileName = "" Then Exit Function
-        openfile = boo2.FileName
+        If OpenFileDialog1.FileName = "" Then Exit Function
+        openfile = OpenFileDialog1.FileName
     End Function
     ''' <summary>
     ''' Root nodes are tag types and their children are tags. Picking a tag loads its details;
