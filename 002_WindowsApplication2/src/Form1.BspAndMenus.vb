@@ -156,10 +156,10 @@ Partial Public Class Form1
                 checkreflexives(this.offset(cnt), this.size(cnt))
                 ' The eight-digit ident is split into four byte values, first pair first.
                 newsize = New Object() {Mid$(this.ident(cnt), 1, 2), Mid$(this.ident(cnt), 3, 2), Mid$(this.ident(cnt), 5, 2), Mid$(this.ident(cnt), 7, 2)}
-                identxx(0) = Convert.ToInt64(newsize(0), 16)
-                identxx(1) = Convert.ToInt64(newsize(1), 16)
-                identxx(2) = Convert.ToInt64(newsize(2), 16)
-                identxx(3) = Convert.ToInt64(newsize(3), 16)
+                identbytes(0) = Convert.ToInt64(newsize(0), 16)
+                identbytes(1) = Convert.ToInt64(newsize(1), 16)
+                identbytes(2) = Convert.ToInt64(newsize(2), 16)
+                identbytes(3) = Convert.ToInt64(newsize(3), 16)
                 bitmapdata((this.size(cnt)))
                 ' The bound is inclusive, so rawoffcount + 1 pointers are patched.
                 For cnt2 = 0 To bitmap.rawoffcount Step 1
@@ -187,10 +187,10 @@ Partial Public Class Form1
                 metaloader(this.offset(cnt), this.size(cnt))
                 checkreflexives(this.offset(cnt), this.size(cnt))
                 newsize2 = New Object() {Mid$(this.ident(cnt), 1, 2), Mid$(this.ident(cnt), 3, 2), Mid$(this.ident(cnt), 5, 2), Mid$(this.ident(cnt), 7, 2)}
-                identxx(0) = Convert.ToInt64(newsize2(0), 16)
-                identxx(1) = Convert.ToInt64(newsize2(1), 16)
-                identxx(2) = Convert.ToInt64(newsize2(2), 16)
-                identxx(3) = Convert.ToInt64(newsize2(3), 16)
+                identbytes(0) = Convert.ToInt64(newsize2(0), 16)
+                identbytes(1) = Convert.ToInt64(newsize2(1), 16)
+                identbytes(2) = Convert.ToInt64(newsize2(2), 16)
+                identbytes(3) = Convert.ToInt64(newsize2(3), 16)
                 sounddata(this.size(cnt))
                 For cnt2 = 0 To snd.rawoffcount Step 1
                     datax = snd.rawoff(cnt2) + adjustment

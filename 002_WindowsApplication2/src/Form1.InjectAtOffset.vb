@@ -106,7 +106,7 @@ Partial Public Class Form1
         If Len(offset.Text) > 0 Then
             selectedmeta = Convert.ToInt64(offset.Text, 16)
             magic = Val(metasize.Text)
-            magicdata = this.tag(ige)
+            magicdata = this.tag(selectedtag)
             OpenFileDialog2.FileName = ""
             nmsg = OpenFileDialog2.ShowDialog
             If nmsg = Windows.Forms.DialogResult.Cancel Then Exit Sub
@@ -258,8 +258,8 @@ Partial Public Class Form1
                     size2offsetcontainerCN(offsetcounter) = loopcounter * 4
                     size2offsetcontainerC(offsetcounter) = calculatedoffset4
                     ' Rebases to the target: the in-block offset plus the chosen map offset
-                    ' plus magictemp1.
-                    newoffset = calculatedoffset4 + selectedmeta + magictemp1
+                    ' plus mapmagic.
+                    newoffset = calculatedoffset4 + selectedmeta + mapmagic
                     newoffsethex = Hex(newoffset)
                     ' This runs once for a model, and modeltypeoffset then becomes 1. It waits
                     ' for the first pointer located past the first recorded offset value.
@@ -771,9 +771,9 @@ Partial Public Class Form1
                             If Len(caloffset(padloop2)) < 2 Then caloffset(padloop2) = "0" & caloffset(padloop2)
                         Next padloop2
                         targethex = caloffset(0) & caloffset(1) & caloffset(2) & caloffset(3)
-                        ' The reverse of the rebase: magictemp1 and the target offset are
+                        ' The reverse of the rebase: mapmagic and the target offset are
                         ' taken off, giving offsets relative to the target entry.
-                        targetoffsetvalue = Convert.ToInt64(targethex, 16) - magictemp1 - targetoffset
+                        targetoffsetvalue = Convert.ToInt64(targethex, 16) - mapmagic - targetoffset
                         targetpointerlocations(targetpointercount) = loopcounter * 4
                         targetpointervalues(targetpointercount) = targetoffsetvalue
                         targetpointercount = targetpointercount + 1
@@ -807,7 +807,7 @@ Partial Public Class Form1
                 Next padloop3
                 targetreflexivehex = caloffset(0) & caloffset(1) & caloffset(2) & caloffset(3)
                 reflexiveraw = Convert.ToInt64(targetreflexivehex, 16)
-                targetreflexivecalc = reflexiveraw - magictemp1 - targetoffset
+                targetreflexivecalc = reflexiveraw - mapmagic - targetoffset
                 targetreflexive = targetreflexivecalc
                 chunkbytes = targetreflexiveend - targetreflexive
                 chunkcount = chunkbytes / 104
@@ -824,9 +824,9 @@ Partial Public Class Form1
                         If Len(caloffset(padloop)) < 2 Then caloffset(padloop) = "0" & caloffset(padloop)
                     Next padloop
                     targetindexhex = caloffset(0) & caloffset(1) & caloffset(2) & caloffset(3)
-                    ' Target index offsets keep map file form (only magictemp1 is taken off),
+                    ' Target index offsets keep map file form (only mapmagic is taken off),
                     ' so they serve directly as file positions.
-                    targetindexoffset = Convert.ToInt64(targetindexhex, 16) - magictemp1
+                    targetindexoffset = Convert.ToInt64(targetindexhex, 16) - mapmagic
                     targetindexoffsets(chunkindex) = targetindexoffset
                     chunkindex = chunkindex + 1
                     targetstructcount = targetstructcount + 1
@@ -841,7 +841,7 @@ Partial Public Class Form1
                             If Len(caloffset(padloop)) < 2 Then caloffset(padloop) = "0" & caloffset(padloop)
                         Next padloop
                         targetpointerhex = caloffset(0) & caloffset(1) & caloffset(2) & caloffset(3)
-                        targetpointeroffset = Convert.ToInt64(targetpointerhex, 16) - magictemp1
+                        targetpointeroffset = Convert.ToInt64(targetpointerhex, 16) - mapmagic
                         targetstructpointers(pointerloop) = targetpointeroffset
                     End If
                 Next pointerloop
@@ -889,7 +889,7 @@ Partial Public Class Form1
                         If Len(caloffset(padloop)) < 2 Then caloffset(padloop) = "0" & caloffset(padloop)
                     Next padloop
                     targetvertexhex = caloffset(0) & caloffset(1) & caloffset(2) & caloffset(3)
-                    targetvertexoffset = Convert.ToInt64(targetvertexhex, 16) - magictemp1
+                    targetvertexoffset = Convert.ToInt64(targetvertexhex, 16) - mapmagic
                     targetvertexoffsets(vertexloop) = targetvertexoffset
                 Next vertexloop
                 firstdone = 0
@@ -957,7 +957,7 @@ Partial Public Class Form1
                 For structloop = 0 To sourcestructcount - 1
                     If indexflag = 0 Then
                         newindexoffset = targetindexoffsets(targetstructcount - 1) + offsetsum
-                        newoffsetvalue = newindexoffset + magictemp1
+                        newoffsetvalue = newindexoffset + mapmagic
                         newoffsethex2 = Hex(newoffsetvalue)
                         offsetsum = offsetsum + sourceindexsizes(reversestruct)
                     End If
@@ -987,7 +987,7 @@ Partial Public Class Form1
                         If Len(caloffset(padloop)) < 2 Then caloffset(padloop) = "0" & caloffset(padloop)
                     Next padloop
                     targetstructhex = caloffset(0) & caloffset(1) & caloffset(2) & caloffset(3)
-                    targetstructoffset = Convert.ToInt64(targetstructhex, 16) - magictemp1
+                    targetstructoffset = Convert.ToInt64(targetstructhex, 16) - mapmagic
                     targetstructoffsets(targetstruct - structdifference) = targetstructoffset
                     targetstruct = targetstruct - 1
                 Next structloop
@@ -1007,7 +1007,7 @@ Partial Public Class Form1
                 ' Walks the source entries from last to first. Each new index pointer goes
                 ' into bytes 4-7 of a 12-byte record in the target block, and the source
                 ' entry's +80 is pointed at that target record in pointer form (plus
-                ' magictemp1).
+                ' mapmagic).
                 For structloop2 = 0 To sourcestructcount - 1
                     indexoffsetstring = indexoffsethex(sourcestruct)
                     caloffset(0) = Val("&H" & Mid(indexoffsetstring, 7, 2))
@@ -1019,7 +1019,7 @@ Partial Public Class Form1
                         targetstructblock(structloop2 * 12 + 5) = caloffset(1)
                         targetstructblock(structloop2 * 12 + 6) = caloffset(2)
                         targetstructblock(structloop2 * 12 + 7) = caloffset(3)
-                        indexstructpointer = targetstructoffsets(targetstructindex) + magictemp1
+                        indexstructpointer = targetstructoffsets(targetstructindex) + mapmagic
                         targetstructindex = targetstructindex - 1
                     End If
                     structpointerhex = Hex(indexstructpointer)
@@ -1055,7 +1055,7 @@ Partial Public Class Form1
                         ' in source order. For example, a base of 0x20000 and a first size of
                         ' 512 put the second run at 0x20200.
                         newvertexoffset = targetvertexoffsets(0) + offsetsum
-                        newoffsetvalue = newvertexoffset + magictemp1
+                        newoffsetvalue = newvertexoffset + mapmagic
                         offsetsum = offsetsum + sourcevertexsizes(structloop)
                     End If
                     vertexoffsetvalues(structloop) = newoffsetvalue
@@ -1078,7 +1078,7 @@ Partial Public Class Form1
                         targetstructblock2(structloop3 * 12 + 5) = caloffset(1)
                         targetstructblock2(structloop3 * 12 + 6) = caloffset(2)
                         targetstructblock2(structloop3 * 12 + 7) = caloffset(3)
-                        vertexstructpointer = targetstructpointers(lastpointerstruct) + structpointeradvance + magictemp1
+                        vertexstructpointer = targetstructpointers(lastpointerstruct) + structpointeradvance + mapmagic
                         structpointeradvance = structpointeradvance + 12
                         structpointerhex2 = Hex(vertexstructpointer)
                         caloffset(0) = Convert.ToInt64(Mid(structpointerhex2, 7, 2), 16)

@@ -33,16 +33,16 @@ Partial Public Class Form1
             Dim answer As Object
             Dim swam As Integer
             Dim identparts(3) As Object
-            ' ident.Text must hold eight hex digits. identxx gets them as four bytes in the
+            ' ident.Text must hold eight hex digits. identbytes gets them as four bytes in the
             ' order typed, and those bytes are written straight into sound and bitmap records.
             identparts(0) = Mid(ident.Text, 1, 2)
             identparts(1) = Mid(ident.Text, 3, 2)
             identparts(2) = Mid(ident.Text, 5, 2)
             identparts(3) = Mid(ident.Text, 7, 2)
-            identxx(0) = Convert.ToInt64(identparts(0), 16)
-            identxx(1) = Convert.ToInt64(identparts(1), 16)
-            identxx(2) = Convert.ToInt64(identparts(2), 16)
-            identxx(3) = Convert.ToInt64(identparts(3), 16)
+            identbytes(0) = Convert.ToInt64(identparts(0), 16)
+            identbytes(1) = Convert.ToInt64(identparts(1), 16)
+            identbytes(2) = Convert.ToInt64(identparts(2), 16)
+            identbytes(3) = Convert.ToInt64(identparts(3), 16)
             Dim magictemp4() As Byte
             Dim magictemp3a, magictemp3b, data, magictemp3al, magictemp3c, magictemp3, magictemp37, namestatus As Object
             Dim indexingx() As Object
@@ -54,7 +54,7 @@ Partial Public Class Form1
             Dim filename2v, filename3v, filename4v, filename2t, filename3t, filename4t As Object
             ' This is the class of the tag selected in the map, and it is compared with mode
             ' below.
-            Dim currentid As Object = this.tag(ige)
+            Dim currentid As Object = this.tag(selectedtag)
             Dim filename2, answerx, injectsnd, injectbit, injectraw4, injectraw8, injectraw6, tempchecker, muta As Object
             Dim injectstrip() As Object
             Dim tempnumstructs As Object
@@ -556,13 +556,13 @@ egress:
                         ' start of the meta, and the result is then rebased at the target
                         ' offset. Example: a stored 0x80012345 with header values summing to
                         ' 0x80012000 gives magic2 = 0x345; with offset 0x100000 the new value
-                        ' is 0x100345 plus magictemp1.
+                        ' is 0x100345 plus mapmagic.
                         magic2 = Convert.ToInt64(magictemp, 16) - magictemp3al - magictemp3a
-                        magictemp2 = magic2 + metaoffset + magictemp1
+                        magictemp2 = magic2 + metaoffset + mapmagic
                         dstskinaddy = Hex(magictemp2)
-                        ' Only pointers whose rebased target, without magictemp1, lies
+                        ' Only pointers whose rebased target, without mapmagic, lies
                         ' strictly between map.tagoffset and map.mapsize are recorded.
-                        If magictemp2 - magictemp1 > map.tagoffset And magictemp2 - magictemp1 < map.mapsize Then
+                        If magictemp2 - mapmagic > map.tagoffset And magictemp2 - mapmagic < map.mapsize Then
                             ' The entry goes into slot count, but count only grows when the
                             ' pointer is rewritten below, so the entry for a pointer that is
                             ' not rewritten is overwritten by the next one.
@@ -683,14 +683,14 @@ egress:
                     ' Only records whose ident field at +52 equals header bytes 8-11 are
                     ' changed. Both +52 and +60 get the typed ident.
                     If meta((er * 124) + mapp + 52) = magictemp4(0) And meta((er * 124) + mapp + 52 + 1) = magictemp4(1) And meta((er * 124) + mapp + 52 + 2) = magictemp4(2) And meta((er * 124) + mapp + 52 + 3) = magictemp4(3) Then
-                        meta((er * 124) + mapp + 52) = identxx(0)
-                        meta((er * 124) + mapp + 53) = identxx(1)
-                        meta((er * 124) + mapp + 54) = identxx(2)
-                        meta((er * 124) + mapp + 55) = identxx(3)
-                        meta((er * 124) + mapp + 60) = identxx(0)
-                        meta((er * 124) + mapp + 61) = identxx(1)
-                        meta((er * 124) + mapp + 62) = identxx(2)
-                        meta((er * 124) + mapp + 63) = identxx(3)
+                        meta((er * 124) + mapp + 52) = identbytes(0)
+                        meta((er * 124) + mapp + 53) = identbytes(1)
+                        meta((er * 124) + mapp + 54) = identbytes(2)
+                        meta((er * 124) + mapp + 55) = identbytes(3)
+                        meta((er * 124) + mapp + 60) = identbytes(0)
+                        meta((er * 124) + mapp + 61) = identbytes(1)
+                        meta((er * 124) + mapp + 62) = identbytes(2)
+                        meta((er * 124) + mapp + 63) = identbytes(3)
 
                         ReDim wha(3)
                         wha(0) = Hex(meta((er * 124) + mapp + 72))
@@ -864,10 +864,10 @@ egress:
                     ' +24 is the little-endian raw offset that gets rebased, and +28 is read
                     ' as the size.
                     If meta((eb * 48) + ahz + 32) = magictemp4(0) And meta((eb * 48) + ahz + 32 + 1) = magictemp4(1) And meta((eb * 48) + ahz + 32 + 2) = magictemp4(2) And meta((eb * 48) + ahz + 32 + 3) = magictemp4(3) Then
-                        meta((eb * 48) + ahz + 32) = identxx(0)
-                        meta((eb * 48) + ahz + 33) = identxx(1)
-                        meta((eb * 48) + ahz + 34) = identxx(2)
-                        meta((eb * 48) + ahz + 35) = identxx(3)
+                        meta((eb * 48) + ahz + 32) = identbytes(0)
+                        meta((eb * 48) + ahz + 33) = identbytes(1)
+                        meta((eb * 48) + ahz + 34) = identbytes(2)
+                        meta((eb * 48) + ahz + 35) = identbytes(3)
 
                         ReDim zyr(3)
                         zyr(0) = Hex(meta((eb * 48) + ahz + 24))
@@ -1140,7 +1140,7 @@ egress:
                 ReDim dstaddy(5000)
                 ReDim dstsource(5000)
                 ' This is the same pointer test as for the source meta, except that the dword
-                ' before must have its top three bytes zero. Subtracting magictemp1 and waffle
+                ' before must have its top three bytes zero. Subtracting mapmagic and waffle
                 ' makes each target relative to the destination meta.
                 For r = 1 To metasizeval / 4 - 1
                     If Hex(bytewrite29(r * 4 + 3)) = "40" Or Hex(bytewrite29(r * 4 + 3)) = "41" Or Hex(bytewrite29(r * 4 + 3)) = "80" Or Hex(bytewrite29(r * 4 + 3)) = "81" Then
@@ -1155,7 +1155,7 @@ egress:
                                 End If
                             Next h11
                             magictemp42 = indexingx(0) + indexingx(1) + indexingx(2) + indexingx(3)
-                            magic3 = Convert.ToInt64(magictemp42, 16) - magictemp1 - waffle
+                            magic3 = Convert.ToInt64(magictemp42, 16) - mapmagic - waffle
                             dstaddy(count2) = r * 4
                             dstsource(count2) = magic3
                             count2 = count2 + 1
@@ -1202,7 +1202,7 @@ egress:
                 magictemp37a = Convert.ToInt64(magictemp43, 16)
                 ' The dword at +0x28 of that block, made relative to the destination meta, is
                 ' where its structure list starts, and destskinend is where it ends.
-                magictemp24 = magictemp37a - magictemp1 - waffle
+                magictemp24 = magictemp37a - mapmagic - waffle
                 destskinstart = magictemp24
                 dayzx = 0
                 strucspan = destskinend - destskinstart
@@ -1225,9 +1225,9 @@ egress:
                         End If
                     Next h10
                     magictemp44 = indexingx(0) + indexingx(1) + indexingx(2) + indexingx(3)
-                    ' Taking off only magictemp1 gives a position in the map file; the FileGet
+                    ' Taking off only mapmagic gives a position in the map file; the FileGet
                     ' calls below use these values directly.
-                    structaddr3 = Convert.ToInt64(magictemp44, 16) - magictemp1
+                    structaddr3 = Convert.ToInt64(magictemp44, 16) - mapmagic
                     injectstrip11(structid) = structaddr3
                     structid = structid + 1
                     dststructs = dststructs + 1
@@ -1245,7 +1245,7 @@ egress:
                             End If
                         Next h10
                         magictemp45 = indexingx(0) + indexingx(1) + indexingx(2) + indexingx(3)
-                        structaddr4 = Convert.ToInt64(magictemp45, 16) - magictemp1
+                        structaddr4 = Convert.ToInt64(magictemp45, 16) - mapmagic
                         injectstrip12(sy) = structaddr4
                     End If
                 Next sy
@@ -1304,7 +1304,7 @@ egress:
                         End If
                     Next h10
                     magictemp46 = indexingx(0) + indexingx(1) + indexingx(2) + indexingx(3)
-                    vertoff = Convert.ToInt64(magictemp46, 16) - magictemp1
+                    vertoff = Convert.ToInt64(magictemp46, 16) - mapmagic
                     vertaddy(vx) = vertoff
                 Next vx
 
@@ -1373,11 +1373,11 @@ egress:
                         ' handed out from the lowest destination index address upward,
                         ' starting with the last source structure. Example: lengths 106, 80
                         ' and 60 for three structures give the last one base + 0, the middle
-                        ' one base + 60 and the first one base + 140. magictemp1 is added back
+                        ' one base + 60 and the first one base + 140. mapmagic is added back
                         ' so the value is stored as an address, and Hex must give eight digits
                         ' for the Mid calls below.
                         gre = injectstrip11(dststructs - 1) + anton
-                        deac = gre + magictemp1
+                        deac = gre + mapmagic
                         tyr = Hex(deac)
                         anton = anton + magictemp71(smash)
                     End If
@@ -1412,7 +1412,7 @@ egress:
                         End If
                     Next h10
                     magictemp47 = indexingx(0) + indexingx(1) + indexingx(2) + indexingx(3)
-                    vertoff2 = Convert.ToInt64(magictemp47, 16) - magictemp1
+                    vertoff2 = Convert.ToInt64(magictemp47, 16) - mapmagic
                     injectstrip15(skinoko - kh) = vertoff2
                     skinoko = skinoko - 1
                 Next hz2
@@ -1455,9 +1455,9 @@ egress:
                         bytewrite22(wi * 12 + 6) = indexingx(2)
                         bytewrite22(wi * 12 + 7) = indexingx(3)
                         ' Each source structure's +80 field, walking down from the last, gets
-                        ' its paired destination value with magictemp1 added back to undo the
+                        ' its paired destination value with mapmagic added back to undo the
                         ' subtraction made when it was read.
-                        giparaw = injectstrip15(tyt) + magictemp1
+                        giparaw = injectstrip15(tyt) + mapmagic
                         tyt = tyt - 1
                         ee = ee + 12
                     End If
@@ -1501,7 +1501,7 @@ egress:
                         ' injectstrip16(1) is the base plus the last structure's vertsizes,
                         ' e.g. base + 3200 for 100 vertices.
                         gre2 = vertaddy(0) + anton
-                        deac = gre2 + magictemp1
+                        deac = gre2 + mapmagic
                         anton = anton + vertsizes(smash)
                     End If
                     injectstrip16(hz2) = deac
@@ -1527,10 +1527,10 @@ egress:
                         bytewrite24(wn * 12 + 7) = indexingx(3)
                         ' Source structure skinoko2, walking down from the last, points at
                         ' table entry wn: the table's file offset plus 12 * wn, plus
-                        ' magictemp1. Example: a table at 0x1000 gives 0x1000, 0x100C and
-                        ' 0x1018 before magictemp1 is added, for the last, second-to-last and
+                        ' mapmagic. Example: a table at 0x1000 gives 0x1000, 0x100C and
+                        ' 0x1018 before mapmagic is added, for the last, second-to-last and
                         ' third-to-last structures.
-                        setvert = injectstrip12(moe2) + ee2 + magictemp1
+                        setvert = injectstrip12(moe2) + ee2 + mapmagic
                         ee2 = ee2 + 12
                         tag8 = Hex(setvert)
                         indexingx(0) = Convert.ToInt64(Mid(tag8, 7, 2), 16)

@@ -205,7 +205,7 @@ Partial Public Class Form1
         ReDim this.ident(10000)
         ReDim this.size(10000)
         ReDim this.fulltag(10000)
-        ReDim identxx(3)
+        ReDim identbytes(3)
         ReDim reflex(10000)
         ReDim reflex2(10000)
         ReDim depend(10000)

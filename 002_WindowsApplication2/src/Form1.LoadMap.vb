@@ -5,7 +5,7 @@ Partial Public Class Form1
 
     ' The map's 2048-byte header, and the tag index header read from tagoffset into indexes 1 to 32.
     Dim mapheader(2047) As Byte
-    Dim tagsize1x(32) As Byte
+    Dim indexheader(32) As Byte
     Dim startname1, lastsize As Object
 
     Public Function loadmap()
@@ -138,14 +138,14 @@ Partial Public Class Form1
 
                 'getting tag index stuff(this is the entire bsp file in hex)
                 'dim fileproperties
-                FileGet(mhandle2, tagsize1x, tagoffset)
+                FileGet(mhandle2, indexheader, tagoffset)
                 FileClose(mhandle2)
 
                 'tag count
-                If Len(Hex(tagsize1x(13))) < 2 Then
-                    tagsize = Hex(tagsize1x(14)) & "0" & Hex(tagsize1x(13))
+                If Len(Hex(indexheader(13))) < 2 Then
+                    tagsize = Hex(indexheader(14)) & "0" & Hex(indexheader(13))
                 Else
-                    tagsize = Hex(tagsize1x(14)) & Hex(tagsize1x(13))
+                    tagsize = Hex(indexheader(14)) & Hex(indexheader(13))
                 End If
                 map.tagoffset = tagoffset
                 tagsize = Val("&H" & tagsize & "&") * &H20
@@ -155,26 +155,26 @@ Partial Public Class Form1
 
                 'get index start
                 Dim ad0(3)
-                ad0(0) = Hex(tagsize1x(4))
-                ad0(1) = Hex(tagsize1x(3))
-                ad0(2) = Hex(tagsize1x(2))
-                ad0(3) = Hex(tagsize1x(1))
+                ad0(0) = Hex(indexheader(4))
+                ad0(1) = Hex(indexheader(3))
+                ad0(2) = Hex(indexheader(2))
+                ad0(3) = Hex(indexheader(1))
 
                 'fix broken hex
-                magictemp1 = ""
+                mapmagic = ""
                 Dim c2
                 For c2 = 0 To 3
                     If Len(ad0(c2)) < 2 Then ad0(c2) = "0" & ad0(c2)
-                    magictemp1 = magictemp1 + ad0(c2)
+                    mapmagic = mapmagic + ad0(c2)
                 Next
-                magictemp1 = Convert.ToInt64(magictemp1, 16)
+                mapmagic = Convert.ToInt64(mapmagic, 16)
 
-                magictemp1 -= tagoffset + map.tagindexheader
-                map.magic = Hex(magictemp1)
-                magic1.Text = Hex(magictemp1)
+                mapmagic -= tagoffset + map.tagindexheader
+                map.magic = Hex(mapmagic)
+                magic1.Text = Hex(mapmagic)
 
                 'create memory to store tag index table
-                ReDim temtag1x(tagsize)
+                ReDim indexentries(tagsize)
                 map.tagsize = tagsize
 
                 'open
@@ -190,16 +190,16 @@ Partial Public Class Form1
 
                     'getting tag index start stuff
                     'dim fileproperties
-                    FileGet(mhandle3, temtag1x, tagoffset + map.tagindexheader + 1)
+                    FileGet(mhandle3, indexentries, tagoffset + map.tagindexheader + 1)
                     FileClose(mhandle3)
 
                     'get index start
                     Dim a1 = 16
                     Dim ad1(3)
-                    ad1(0) = Hex(temtag1x(a1 + 3))
-                    ad1(1) = Hex(temtag1x(a1 + 2))
-                    ad1(2) = Hex(temtag1x(a1 + 1))
-                    ad1(3) = Hex(temtag1x(a1 + 0))
+                    ad1(0) = Hex(indexentries(a1 + 3))
+                    ad1(1) = Hex(indexentries(a1 + 2))
+                    ad1(2) = Hex(indexentries(a1 + 1))
+                    ad1(3) = Hex(indexentries(a1 + 0))
 
                     'fix broken hex
                     Dim ty = ""
@@ -209,15 +209,15 @@ Partial Public Class Form1
                         ty = ty & ad1(i2)
                     Next
                     startname1 = Convert.ToInt64(ty, 16)
-                    startname1 -= magictemp1
+                    startname1 -= mapmagic
                     Dim str1 = ""
 
                     'get vertex size
                     Dim ad3(3)
-                    ad3(0) = Hex(tagsize1x(24))
-                    ad3(1) = Hex(tagsize1x(23))
-                    ad3(2) = Hex(tagsize1x(22))
-                    ad3(3) = Hex(tagsize1x(21))
+                    ad3(0) = Hex(indexheader(24))
+                    ad3(1) = Hex(indexheader(23))
+                    ad3(2) = Hex(indexheader(22))
+                    ad3(3) = Hex(indexheader(21))
 
                     'fix broken hex
                     For i2 = 0 To 3
@@ -230,10 +230,10 @@ Partial Public Class Form1
                     str1 = ""
 
                     'get index size
-                    ad3(0) = Hex(tagsize1x(32))
-                    ad3(1) = Hex(tagsize1x(31))
-                    ad3(2) = Hex(tagsize1x(30))
-                    ad3(3) = Hex(tagsize1x(29))
+                    ad3(0) = Hex(indexheader(32))
+                    ad3(1) = Hex(indexheader(31))
+                    ad3(2) = Hex(indexheader(30))
+                    ad3(3) = Hex(indexheader(29))
 
                     'fix broken hex
                     For i2 = 0 To 3
@@ -257,20 +257,20 @@ Partial Public Class Form1
                     'doing hashes instead of tags and tag names will speed up determining tag classes
                     'start the loop
                     For ad = 0 To tagcount1 - 1
-                        fg(0) = temtag1x(ad * &H20 + &HB)
-                        fg(1) = temtag1x(ad * &H20 + &HA)
-                        fg(2) = temtag1x(ad * &H20 + &H9)
-                        fg(3) = temtag1x(ad * &H20 + &H8)
+                        fg(0) = indexentries(ad * &H20 + &HB)
+                        fg(1) = indexentries(ad * &H20 + &HA)
+                        fg(2) = indexentries(ad * &H20 + &H9)
+                        fg(3) = indexentries(ad * &H20 + &H8)
 
-                        fg(4) = temtag1x(ad * &H20 + &H7)
-                        fg(5) = temtag1x(ad * &H20 + &H6)
-                        fg(6) = temtag1x(ad * &H20 + &H5)
-                        fg(7) = temtag1x(ad * &H20 + &H4)
+                        fg(4) = indexentries(ad * &H20 + &H7)
+                        fg(5) = indexentries(ad * &H20 + &H6)
+                        fg(6) = indexentries(ad * &H20 + &H5)
+                        fg(7) = indexentries(ad * &H20 + &H4)
 
-                        fg(8) = temtag1x(ad * &H20 + &H3)
-                        fg(9) = temtag1x(ad * &H20 + &H2)
-                        fg(10) = temtag1x(ad * &H20 + &H1)
-                        fg(11) = temtag1x(ad * &H20 + &H0)
+                        fg(8) = indexentries(ad * &H20 + &H3)
+                        fg(9) = indexentries(ad * &H20 + &H2)
+                        fg(10) = indexentries(ad * &H20 + &H1)
+                        fg(11) = indexentries(ad * &H20 + &H0)
 
                         'fix broken hex
                         Dim hg(11)
@@ -307,10 +307,10 @@ Partial Public Class Form1
                         'get name string
                         Dim bfc = (ad * &H20) + &H10
                         Dim ad10(3)
-                        ad10(0) = Hex(temtag1x(bfc + 3))
-                        ad10(1) = Hex(temtag1x(bfc + 2))
-                        ad10(2) = Hex(temtag1x(bfc + 1))
-                        ad10(3) = Hex(temtag1x(bfc + 0))
+                        ad10(0) = Hex(indexentries(bfc + 3))
+                        ad10(1) = Hex(indexentries(bfc + 2))
+                        ad10(2) = Hex(indexentries(bfc + 1))
+                        ad10(3) = Hex(indexentries(bfc + 0))
 
                         'fix broken hex
                         Dim ty5 = ""
@@ -343,10 +343,10 @@ Partial Public Class Form1
                         'grab tag offset
                         Dim bfc2 = (ad * &H20) + &H14
                         Dim ad11(3)
-                        ad11(0) = Hex(temtag1x(bfc2 + 3))
-                        ad11(1) = Hex(temtag1x(bfc2 + 2))
-                        ad11(2) = Hex(temtag1x(bfc2 + 1))
-                        ad11(3) = Hex(temtag1x(bfc2 + 0))
+                        ad11(0) = Hex(indexentries(bfc2 + 3))
+                        ad11(1) = Hex(indexentries(bfc2 + 2))
+                        ad11(2) = Hex(indexentries(bfc2 + 1))
+                        ad11(3) = Hex(indexentries(bfc2 + 0))
 
                         'fix broken hex
                         Dim ty7 = ""
@@ -355,17 +355,17 @@ Partial Public Class Form1
                             ty7 = ty7 & ad11(i2)
                         Next
                         Dim ty8 = Convert.ToInt64(ty7, 16)
-                        magictemp1 = Convert.ToInt64(magic1.Text, 16)
-                        ty8 -= magictemp1
+                        mapmagic = Convert.ToInt64(magic1.Text, 16)
+                        ty8 -= mapmagic
                         this.offset(ad) = ty8
 
                         'get ident for this tag
                         Dim bfc3 = (ad * &H20) + &HC
                         Dim ad12(3)
-                        ad12(0) = Hex(temtag1x(bfc3))
-                        ad12(1) = Hex(temtag1x(bfc3 + 1))
-                        ad12(2) = Hex(temtag1x(bfc3 + 2))
-                        ad12(3) = Hex(temtag1x(bfc3 + 3))
+                        ad12(0) = Hex(indexentries(bfc3))
+                        ad12(1) = Hex(indexentries(bfc3 + 1))
+                        ad12(2) = Hex(indexentries(bfc3 + 2))
+                        ad12(3) = Hex(indexentries(bfc3 + 3))
 
                         'fix broken hex
                         Dim ty9 = ""
@@ -386,10 +386,10 @@ Partial Public Class Form1
                         If ad <> tagcount1 - 1 Then
                             Dim bfc4 = ((ad * &H20) + 20) + &H20
                             Dim ad13(3)
-                            ad13(0) = Hex(temtag1x(bfc4 + 3))
-                            ad13(1) = Hex(temtag1x(bfc4 + 2))
-                            ad13(2) = Hex(temtag1x(bfc4 + 1))
-                            ad13(3) = Hex(temtag1x(bfc4))
+                            ad13(0) = Hex(indexentries(bfc4 + 3))
+                            ad13(1) = Hex(indexentries(bfc4 + 2))
+                            ad13(2) = Hex(indexentries(bfc4 + 1))
+                            ad13(3) = Hex(indexentries(bfc4))
 
                             Dim ty12 = ""
                             For i2 = 0 To 3
@@ -397,7 +397,7 @@ Partial Public Class Form1
                                 ty12 = ty12 & ad13(i2)
                             Next
                             Dim ty13 = Convert.ToInt64(ty12, 16)
-                            ty13 -= magictemp1
+                            ty13 -= mapmagic
                             ty13 -= ty8
                             this.size(ad) = ty13
                         Else

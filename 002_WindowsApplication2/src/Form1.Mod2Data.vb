@@ -103,9 +103,9 @@ Partial Public Class Form1
 
         verticestemp = metatemp(0) + metatemp(1) + metatemp(2) + metatemp(3)
         startpos = Convert.ToInt64(verticestemp, 16)
-        ' Stored pointers carry magictemp1 and offset2, which are subtracted to get a metaload
+        ' Stored pointers carry mapmagic and offset2, which are subtracted to get a metaload
         ' index and added back when new pointers are written.
-        startdata = startpos - magictemp1 - offset2
+        startdata = startpos - mapmagic - offset2
         modelend = startdata
         sizefile = modelend - holdsvar
 
@@ -277,7 +277,7 @@ Partial Public Class Form1
             End If
 
 
-            getfrommetatemp = mod2.startofmodel + l * 104 + offset2 + magictemp1
+            getfrommetatemp = mod2.startofmodel + l * 104 + offset2 + mapmagic
             getaddress = Hex(getfrommetatemp)
             Do While Len(getaddress) < 8
                 getaddress = "0" + getaddress
@@ -300,7 +300,7 @@ Partial Public Class Form1
         If reflexfound = 1 Then
 
             a = reflex(4)
-            getfrommetatemp = temp + offset2 + magictemp1
+            getfrommetatemp = temp + offset2 + mapmagic
 
             getaddress = Hex(getfrommetatemp)
             Do While Len(getaddress) < 8
@@ -315,7 +315,7 @@ Partial Public Class Form1
         If reflexfound = 0 Then
 
             a = reflex(3)
-            getfrommetatemp = temp + offset2 + magictemp1
+            getfrommetatemp = temp + offset2 + mapmagic
 
             getaddress = Hex(getfrommetatemp)
             Do While Len(getaddress) < 8

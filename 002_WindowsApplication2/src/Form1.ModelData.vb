@@ -75,9 +75,9 @@ Partial Public Class Form1
 
         number1 = Convert.ToInt64(number0, 16)
 
-        ' Subtracting magictemp1 and offset2 turns the stored address into an index within
+        ' Subtracting mapmagic and offset2 turns the stored address into an index within
         ' metaload.
-        temp2 = ((number1 - magictemp1) - offset2)
+        temp2 = ((number1 - mapmagic) - offset2)
 
         limit = temp2
 
@@ -124,7 +124,7 @@ Partial Public Class Form1
 
             hexoffset = polytemp12(0) + polytemp12(1) + polytemp12(2) + polytemp12(3)
 
-            fileoffset = Convert.ToInt64(hexoffset, 16) - magictemp1
+            fileoffset = Convert.ToInt64(hexoffset, 16) - mapmagic
 
             polyarray1(filecounter) = fileoffset
 
@@ -141,7 +141,7 @@ Partial Public Class Form1
 
             hexsize = polytemp12(0) + polytemp12(1) + polytemp12(2) + polytemp12(3)
 
-            filesize = Convert.ToInt64(hexsize, 16) - magictemp1
+            filesize = Convert.ToInt64(hexsize, 16) - mapmagic
 
             polyarray2(l) = filesize 'calculated file size
 
@@ -166,7 +166,7 @@ Partial Public Class Form1
 
                 hexoffset2 = polytemp12(0) + polytemp12(1) + polytemp12(2) + polytemp12(3)
 
-                fileoffset2 = Convert.ToInt64(hexoffset2, 16) - magictemp1
+                fileoffset2 = Convert.ToInt64(hexoffset2, 16) - mapmagic
 
                 polyarray4(lo) = fileoffset2
             End If
@@ -264,7 +264,7 @@ Partial Public Class Form1
 
                 hexoffset3 = polytemp12(0) + polytemp12(1) + polytemp12(2) + polytemp12(3)
 
-                fileoffset3 = Convert.ToInt64(hexoffset3, 16) - magictemp1
+                fileoffset3 = Convert.ToInt64(hexoffset3, 16) - mapmagic
 
                 polyarray3(x) = fileoffset3
 

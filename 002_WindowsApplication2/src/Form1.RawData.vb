@@ -6,7 +6,7 @@ Partial Public Class Form1
     Dim reflex() As Object
     Dim reflex2() As Object
     Dim metaload() As Byte
-    Dim magictemp1, mhandle2, mhandlesize2, tagoffset As Object
+    Dim mapmagic, mhandle2, mhandlesize2, tagoffset As Object
 #Region " Windows Form Designer generated code "
     Friend WithEvents filename1 As System.Windows.Forms.TextBox
 #End Region
@@ -32,7 +32,7 @@ Partial Public Class Form1
                     z = sub1(0) + sub1(1) + sub1(2) + sub1(3)
                     ' Reading the bytes high to low turns the little-endian pointer into a value;
                     ' subtracting the magic and offset2 makes it relative to the tag.
-                    refoff = Convert.ToInt64(z, 16) - offset2 - magictemp1
+                    refoff = Convert.ToInt64(z, 16) - offset2 - mapmagic
                     If (((refoff + offset2) > map.tagoffset) And ((refoff + offset2) < map.mapsize)) Then
                         reflex(reflexcount) = x * 4
                         reflex2(reflexcount) = refoff
@@ -67,8 +67,8 @@ Partial Public Class Form1
         ReDim snd.rawoff(data3 - 1)
         ReDim snd.rawoffloc(data3 - 1)
         For y = 0 To data3 - 1
-            ' Only records whose bytes 52 to 55 match identxx are used.
-            If metaload(((y * 124) + snddataoff + 52)) = identxx(0) And metaload(((y * 124) + snddataoff + 52) + 1) = identxx(1) And metaload(((y * 124) + snddataoff + 52) + 2) = identxx(2) And metaload(((y * 124) + snddataoff + 52) + 3) = identxx(3) Then
+            ' Only records whose bytes 52 to 55 match identbytes are used.
+            If metaload(((y * 124) + snddataoff + 52)) = identbytes(0) And metaload(((y * 124) + snddataoff + 52) + 1) = identbytes(1) And metaload(((y * 124) + snddataoff + 52) + 2) = identbytes(2) And metaload(((y * 124) + snddataoff + 52) + 3) = identbytes(3) Then
                 Dim sub2(3) As Object
                 sub2(0) = Hex(metaload((((y * 124) + snddataoff + 72))))
                 sub2(1) = Hex(metaload((((y * 124) + snddataoff + 73))))
@@ -117,7 +117,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Fills bitmap the way sounddata fills snd, from the 48-byte records that run from the
     ''' target of the second reflexive to the meta's end. A record is the tag's own when bytes
-    ''' 32-35 equal identxx; bytes 24-27 hold its raw offset and 28-31 its size.
+    ''' 32-35 equal identbytes; bytes 24-27 hold its raw offset and 28-31 its size.
     ''' </summary>
     Function bitmapdata(ByVal size) As Object
         Dim bitmdataoff, y, off, data3, lastsz As Object
@@ -128,7 +128,7 @@ Partial Public Class Form1
         off = 0
         For y = 0 To data3 - 1
             Dim rec = (y * 48) + bitmdataoff
-            If metaload(rec + 32) = identxx(0) And metaload(rec + 33) = identxx(1) And metaload(rec + 34) = identxx(2) And metaload(rec + 35) = identxx(3) Then
+            If metaload(rec + 32) = identbytes(0) And metaload(rec + 33) = identbytes(1) And metaload(rec + 34) = identbytes(2) And metaload(rec + 35) = identbytes(3) Then
                 bitmap.rawoff(off) = BitConverter.ToInt32(metaload, rec + 24)
                 bitmap.rawoffloc(off) = rec + 24
                 lastsz = BitConverter.ToInt32(metaload, rec + 28)

@@ -3,7 +3,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' Writes the selected tag types and the typed name offset into entry ige of the tag table,
+    ''' Writes the selected tag types and the typed name offset into entry selectedtag of the tag table,
     ''' then writes the padded name at the address held in that entry.
     ''' </summary>
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
@@ -41,7 +41,7 @@ Partial Public Class Form1
         conf3(2) = Val(Asc(Mid(temptagtype3, 3, 1)))
         conf3(3) = Val(Asc(Mid(temptagtype3, 4, 1)))
 
-        tagnameoffset = Convert.ToInt64(offset.Text, 16) + magictemp1
+        tagnameoffset = Convert.ToInt64(offset.Text, 16) + mapmagic
 
         ' The slicing below assumes Hex gives exactly eight digits. For example, "80A1B2C3"
         ' becomes bytes C3, B2, A1, 80, least significant first.
@@ -53,29 +53,29 @@ Partial Public Class Form1
         tagnameoffset4(3) = Convert.ToInt64(Mid(tagnameoffset, 1, 2), 16)
 
 
-        temnew = ige
+        temnew = selectedtag
 
         ' Entries are 32 bytes wide. Each four-character code is stored back to front, and bytes
         ' 12-19 are left unchanged.
-        temtag1x(((temnew * 32) + 0)) = conf1(3)
-        temtag1x(((temnew * 32) + 1)) = conf1(2)
-        temtag1x(((temnew * 32) + 2)) = conf1(1)
-        temtag1x(((temnew * 32) + 3)) = conf1(0)
+        indexentries(((temnew * 32) + 0)) = conf1(3)
+        indexentries(((temnew * 32) + 1)) = conf1(2)
+        indexentries(((temnew * 32) + 2)) = conf1(1)
+        indexentries(((temnew * 32) + 3)) = conf1(0)
 
-        temtag1x(((temnew * 32) + 4)) = conf2(3)
-        temtag1x(((temnew * 32) + 5)) = conf2(2)
-        temtag1x(((temnew * 32) + 6)) = conf2(1)
-        temtag1x(((temnew * 32) + 7)) = conf2(0)
+        indexentries(((temnew * 32) + 4)) = conf2(3)
+        indexentries(((temnew * 32) + 5)) = conf2(2)
+        indexentries(((temnew * 32) + 6)) = conf2(1)
+        indexentries(((temnew * 32) + 7)) = conf2(0)
 
-        temtag1x(((temnew * 32) + 8)) = conf3(3)
-        temtag1x(((temnew * 32) + 9)) = conf3(2)
-        temtag1x(((temnew * 32) + 10)) = conf3(1)
-        temtag1x(((temnew * 32) + 11)) = conf3(0)
+        indexentries(((temnew * 32) + 8)) = conf3(3)
+        indexentries(((temnew * 32) + 9)) = conf3(2)
+        indexentries(((temnew * 32) + 10)) = conf3(1)
+        indexentries(((temnew * 32) + 11)) = conf3(0)
 
-        temtag1x(((temnew * 32) + 20)) = tagnameoffset4(0)
-        temtag1x(((temnew * 32) + 21)) = tagnameoffset4(1)
-        temtag1x(((temnew * 32) + 22)) = tagnameoffset4(2)
-        temtag1x(((temnew * 32) + 23)) = tagnameoffset4(3)
+        indexentries(((temnew * 32) + 20)) = tagnameoffset4(0)
+        indexentries(((temnew * 32) + 21)) = tagnameoffset4(1)
+        indexentries(((temnew * 32) + 22)) = tagnameoffset4(2)
+        indexentries(((temnew * 32) + 23)) = tagnameoffset4(3)
 
         mhandle3 = FreeFile()
 
@@ -91,15 +91,15 @@ Partial Public Class Form1
 
         ' The whole table is written back. FilePut positions start at 1, so this starts at byte
         ' tagoffset + 36.
-        FilePut(mhandle3, temtag1x, CInt(tagoffset) + 37)
+        FilePut(mhandle3, indexentries, CInt(tagoffset) + 37)
         FileClose(mhandle3)
 
         Dim metainfo(3)
         ' Bytes 16-19 are read as a little-endian address and rebuilt as a big-endian hex string.
-        metainfo(0) = Hex(temtag1x(((temnew * 32) + 19))) 'To the end of the tag
-        metainfo(1) = Hex(temtag1x(((temnew * 32) + 18)))
-        metainfo(2) = Hex(temtag1x(((temnew * 32) + 17)))
-        metainfo(3) = Hex(temtag1x(((temnew * 32) + 16)))
+        metainfo(0) = Hex(indexentries(((temnew * 32) + 19))) 'To the end of the tag
+        metainfo(1) = Hex(indexentries(((temnew * 32) + 18)))
+        metainfo(2) = Hex(indexentries(((temnew * 32) + 17)))
+        metainfo(3) = Hex(indexentries(((temnew * 32) + 16)))
 
         Dim newtagoffset, newtagoffset2, newtagoffset3
         For count = 0 To 3
@@ -107,7 +107,7 @@ Partial Public Class Form1
             If Len(metainfo(count)) < 2 Then metainfo(count) = "0" & metainfo(count)
         Next
         newtagoffset = (metainfo(0) & metainfo(1) & metainfo(2) & metainfo(3))
-        newtagoffset2 = Convert.ToInt64(newtagoffset, 16) - magictemp1
+        newtagoffset2 = Convert.ToInt64(newtagoffset, 16) - mapmagic
         newtagoffset3 = (newtagoffset2 - map.tagnamestart)
 
         Dim templen

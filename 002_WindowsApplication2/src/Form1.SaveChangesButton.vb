@@ -1,7 +1,7 @@
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Dim temtag1x() As Byte
+    Dim indexentries() As Byte
 
 #Region "Save Changes"
     Private Sub savechangesbutton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -44,7 +44,7 @@ Partial Public Class Form1
         temp1x(2) = Convert.ToInt64(Mid(temp3x, 5, 2), 16)
         temp1x(3) = Convert.ToInt64(Mid(temp3x, 7, 2), 16)
         'name offset
-        temp4x = Convert.ToInt64(offset.Text, 16) + magictemp1 'this is location
+        temp4x = Convert.ToInt64(offset.Text, 16) + mapmagic 'this is location
         temp4x = Hex(temp4x)
         Dim temp8x() As Byte = New Byte(3) {}
         ' This assumes Hex gave exactly eight digits. Bytes are taken lowest first, so 12345678 is
@@ -54,29 +54,29 @@ Partial Public Class Form1
         temp8x(2) = Convert.ToInt64(Mid(temp4x, 3, 2), 16)
         temp8x(3) = Convert.ToInt64(Mid(temp4x, 1, 2), 16)
 
-        temp2x = ige
-        ' Each index entry is 32 bytes at position ige. Hex text is read high byte first, so the
+        temp2x = selectedtag
+        ' Each index entry is 32 bytes at position selectedtag. Hex text is read high byte first, so the
         ' bytes go in reversed, stored little-endian.
-        temtag1x(temp2x * 32 + 0) = temp7x(3) 'id
-        temtag1x(temp2x * 32 + 1) = temp7x(2) 'id
-        temtag1x(temp2x * 32 + 2) = temp7x(1) 'id
-        temtag1x(temp2x * 32 + 3) = temp7x(0) 'id
+        indexentries(temp2x * 32 + 0) = temp7x(3) 'id
+        indexentries(temp2x * 32 + 1) = temp7x(2) 'id
+        indexentries(temp2x * 32 + 2) = temp7x(1) 'id
+        indexentries(temp2x * 32 + 3) = temp7x(0) 'id
 
-        temtag1x(temp2x * 32 + 4) = temp73x(3) 'class
-        temtag1x(temp2x * 32 + 5) = temp73x(2) 'class
-        temtag1x(temp2x * 32 + 6) = temp73x(1) 'class
-        temtag1x(temp2x * 32 + 7) = temp73x(0) 'class
+        indexentries(temp2x * 32 + 4) = temp73x(3) 'class
+        indexentries(temp2x * 32 + 5) = temp73x(2) 'class
+        indexentries(temp2x * 32 + 6) = temp73x(1) 'class
+        indexentries(temp2x * 32 + 7) = temp73x(0) 'class
 
         'copy map
-        temtag1x(temp2x * 32 + 8) = temp1x(3)
-        temtag1x(temp2x * 32 + 9) = temp1x(2)
-        temtag1x(temp2x * 32 + 10) = temp1x(1)
-        temtag1x(temp2x * 32 + 11) = temp1x(0)
+        indexentries(temp2x * 32 + 8) = temp1x(3)
+        indexentries(temp2x * 32 + 9) = temp1x(2)
+        indexentries(temp2x * 32 + 10) = temp1x(1)
+        indexentries(temp2x * 32 + 11) = temp1x(0)
 
-        temtag1x(temp2x * 32 + 20) = temp8x(0)
-        temtag1x(temp2x * 32 + 21) = temp8x(1)
-        temtag1x(temp2x * 32 + 22) = temp8x(2)
-        temtag1x(temp2x * 32 + 23) = temp8x(3)
+        indexentries(temp2x * 32 + 20) = temp8x(0)
+        indexentries(temp2x * 32 + 21) = temp8x(1)
+        indexentries(temp2x * 32 + 22) = temp8x(2)
+        indexentries(temp2x * 32 + 23) = temp8x(3)
 
         'copy to metadata
 
@@ -91,14 +91,14 @@ Partial Public Class Form1
         End If
 
         ' The whole index array is written back, not only the edited entry.
-        FilePut(mhandle3, temtag1x, CInt(tagoffset) + 37)
+        FilePut(mhandle3, indexentries, CInt(tagoffset) + 37)
         FileClose(mhandle3)
         Dim testingxz(3)
         ' Reads the pointer at entry bytes 16-19 back from little-endian into hex text.
-        testingxz(0) = Hex(temtag1x(temp2x * 32 + 19))
-        testingxz(1) = Hex(temtag1x(temp2x * 32 + 18))
-        testingxz(2) = Hex(temtag1x(temp2x * 32 + 17))
-        testingxz(3) = Hex(temtag1x(temp2x * 32 + 16))
+        testingxz(0) = Hex(indexentries(temp2x * 32 + 19))
+        testingxz(1) = Hex(indexentries(temp2x * 32 + 18))
+        testingxz(2) = Hex(indexentries(temp2x * 32 + 17))
+        testingxz(3) = Hex(indexentries(temp2x * 32 + 16))
 
         ' Pads each byte to two digits (5 becomes 05) so the joined string stays eight digits
         ' long.
@@ -107,7 +107,7 @@ Partial Public Class Form1
         Next x
 
         Dim test29 = testingxz(0) + testingxz(1) + testingxz(2) + testingxz(3)
-        Dim nameoffset = Convert.ToInt64(CStr(test29), 16) - magictemp1 'where string starts
+        Dim nameoffset = Convert.ToInt64(CStr(test29), 16) - mapmagic 'where string starts
         Dim topoff = nameoffset - map.tagnamestart 'Meta off + namex = pointer
 
         'Offset minus the startmeta

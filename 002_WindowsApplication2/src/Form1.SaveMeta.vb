@@ -3,7 +3,7 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Function savemeta(ByVal xoffset, ByVal xsize, ByVal xtype, ByRef shut, ByVal cracksmoker)
+    Function savemeta(ByVal xoffset, ByVal xsize, ByVal xtype, ByRef exportname, ByVal bspident)
         Dim rawout As Object = 0
         Dim loop1, loop2, tempwrite
         Dim bsptemp2
@@ -70,9 +70,9 @@ Partial Public Class Form1
         ' Binary mode opens without truncating, so the outputs of an earlier export to this name
         ' go first; less data written over one would keep its old tail.
         For Each ext In New String() {".data", ".datx", ".idat", ".vdat", ".inti", ".intv", ".rdat"}
-            File.Delete(shut + ext)
+            File.Delete(exportname + ext)
         Next
-        Dim xtextfile As New FileStream(shut + ".txt", FileMode.Create)
+        Dim xtextfile As New FileStream(exportname + ".txt", FileMode.Create)
         Dim outreport As New StreamWriter(xtextfile)
         Dim reportline = ""
 
@@ -104,8 +104,8 @@ Partial Public Class Form1
         Do Until Len(templength) >= 8
             templength = "0" + templength
         Loop
-        Dim identtemp = this.name(ige)
-        ' Header layout: 0-3 magic1, 4-7 meta offset, 8-11 identxx, 12-23 tag, 24-27 bsp magic
+        Dim identtemp = this.name(selectedtag)
+        ' Header layout: 0-3 magic1, 4-7 meta offset, 8-11 identbytes, 12-23 tag, 24-27 bsp magic
         ' (type 4 only, else zero), 28 on the name with one byte per character and no
         ' terminator.
         Dim magic(27 + Len(identtemp)) As Byte
@@ -119,11 +119,11 @@ Partial Public Class Form1
         magic(6) = Convert.ToInt64(Mid(templength, 5, 2), 16)
         magic(7) = Convert.ToInt64(Mid(templength, 7, 2), 16)
 
-        magic(8) = identxx(0)
-        magic(9) = identxx(1)
-        magic(10) = identxx(2)
-        magic(11) = identxx(3)
-        Dim tagtemp = this.fulltag(ige)
+        magic(8) = identbytes(0)
+        magic(9) = identbytes(1)
+        magic(10) = identbytes(2)
+        magic(11) = identbytes(3)
+        Dim tagtemp = this.fulltag(selectedtag)
 
         ' The 24 hex digits of fulltag are written in reverse byte order: "0102...0C" puts 0C
         ' at magic(12) and 01 at magic(23).
@@ -141,7 +141,7 @@ Partial Public Class Form1
         magic(23) = Convert.ToInt64(Mid(tagtemp, 1, 2), 16)
         If exportdllout = 1 Then
             For loop1 = 0 To bsp.count - 1
-                If cracksmoker = bsp.ident(loop1) Then
+                If bspident = bsp.ident(loop1) Then
                     bsptemp2 = Hex(bsp.magic(loop1))
                     Exit For
                 End If
@@ -186,10 +186,10 @@ Partial Public Class Form1
                     Next loop2
                     searchtemp = searchtemp1(0) + searchtemp1(1) + searchtemp1(2) + searchtemp1(3)
 
-                    ' Example: bytes 10 20 00 80 give "80002010", and magictemp1 and
+                    ' Example: bytes 10 20 00 80 give "80002010", and mapmagic and
                     ' metaoffset are taken off that. Only positive results are kept: list 1
                     ' holds the pointer's byte position in meta, list 2 the target.
-                    tempwrite = Convert.ToInt64(searchtemp, 16) - metaoffset - magictemp1
+                    tempwrite = Convert.ToInt64(searchtemp, 16) - metaoffset - mapmagic
 
                     If tempwrite > 0 Then
                         searchtempwrite1(searchtempwrite) = loop1 * 4
@@ -242,7 +242,7 @@ Partial Public Class Form1
                 End If
             Next loop1
             ' Little-endian dword at 40..43 of the block, made relative to meta by taking off
-            ' magictemp1 and metaoffset.
+            ' mapmagic and metaoffset.
             temptable(0) = Hex(meta(metaoffsettemp1 + 43))
             temptable(1) = Hex(meta(metaoffsettemp1 + 42))
             temptable(2) = Hex(meta(metaoffsettemp1 + 41))
@@ -255,7 +255,7 @@ Partial Public Class Form1
             Next loop1
             Dim temptable1 = temptable(0) + temptable(1) + temptable(2) + temptable(3)
             tagoffsettemp = Convert.ToInt64(temptable1, 16)
-            Dim tagoffsettemp1 = tagoffsettemp - magictemp1 - metaoffset
+            Dim tagoffsettemp1 = tagoffsettemp - mapmagic - metaoffset
             metaoffsettemp1 = tagoffsettemp1
             Dim tagoffsettemp3 = 0
             Dim tagcount1 = vector1temp - metaoffsettemp1
@@ -290,9 +290,9 @@ Partial Public Class Form1
                 Next tagcounter
 
                 Dim tagoffsettemp8 = temptable(0) + temptable(1) + temptable(2) + temptable(3)
-                Dim tagoffsettemp7 = Convert.ToInt64(tagoffsettemp8, 16) - magictemp1
+                Dim tagoffsettemp7 = Convert.ToInt64(tagoffsettemp8, 16) - mapmagic
 
-                ' These are file positions, not meta positions: only magictemp1 is taken off,
+                ' These are file positions, not meta positions: only mapmagic is taken off,
                 ' so they go straight to FileGet with the 1-based +1.
                 varoffset2(tagcountlocal) = tagoffsettemp7
 
@@ -309,7 +309,7 @@ Partial Public Class Form1
                 Next tagcounter
 
                 Dim tagoffsettempa1 = temptable(0) + temptable(1) + temptable(2) + temptable(3)
-                Dim tagoffsettempa2 = Convert.ToInt64(tagoffsettempa1, 16) - magictemp1
+                Dim tagoffsettempa2 = Convert.ToInt64(tagoffsettempa1, 16) - mapmagic
 
                 outputline(tagcounter2local) = tagoffsettempa2
 
@@ -333,7 +333,7 @@ Partial Public Class Form1
                         End If
                     Next tagcounter
                     Dim tagoffsettempa1 = temptable(0) + temptable(1) + temptable(2) + temptable(3)
-                    Dim tagoffsettempa2 = Convert.ToInt64(tagoffsettempa1, 16) - magictemp1
+                    Dim tagoffsettempa2 = Convert.ToInt64(tagoffsettempa1, 16) - mapmagic
 
                     outputline1(loop1) = tagoffsettempa2
                 End If
@@ -418,7 +418,7 @@ Partial Public Class Form1
                     End If
                 Next tagcounter
                 Dim tagoffsettempb1 = temptable(0) + temptable(1) + temptable(2) + temptable(3)
-                Dim tagoffsettempb2 = Convert.ToInt64(tagoffsettempb1, 16) - magictemp1
+                Dim tagoffsettempb2 = Convert.ToInt64(tagoffsettempb1, 16) - mapmagic
 
                 temptaginstance(tempcount1a) = tagoffsettempb2
             Next tempcount1a
@@ -470,23 +470,23 @@ Partial Public Class Form1
 
             'write bits here
             Dim bincount = FreeFile()
-            FileOpen(bincount, shut + ".idat", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(bincount, exportname + ".idat", OpenMode.Binary, OpenAccess.Write)
             FilePut(bincount, writedata, 1)
             FileClose(bincount)
 
             bincount = FreeFile()
-            FileOpen(bincount, shut + ".vdat", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(bincount, exportname + ".vdat", OpenMode.Binary, OpenAccess.Write)
             FilePut(bincount, tagfinal, 1)
             FileClose(bincount)
 
             bincount = FreeFile()
-            FileOpen(bincount, shut + ".inti", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(bincount, exportname + ".inti", OpenMode.Binary, OpenAccess.Write)
             ' outidat was sized (0), so this writes a single zero byte.
             FilePut(bincount, outidat, 1)
             FileClose(bincount)
 
             bincount = FreeFile()
-            FileOpen(bincount, shut + ".intv", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(bincount, exportname + ".intv", OpenMode.Binary, OpenAccess.Write)
             FilePut(bincount, tagblock, 1)
             FileClose(bincount)
         End If
@@ -495,17 +495,17 @@ Partial Public Class Form1
             Dim bitmapdata As Integer
 
             bitmapdata = FreeFile()
-            FileOpen(bitmapdata, shut + ".data", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(bitmapdata, exportname + ".data", OpenMode.Binary, OpenAccess.Write)
             FilePut(bitmapdata, mod2.fixedmeta, 1)
             FileClose(bitmapdata)
 
             bitmapdata = FreeFile()
-            FileOpen(bitmapdata, shut + ".idat", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(bitmapdata, exportname + ".idat", OpenMode.Binary, OpenAccess.Write)
             FilePut(bitmapdata, mod2.rawdatai, 1)
             FileClose(bitmapdata)
 
             bitmapdata = FreeFile()
-            FileOpen(bitmapdata, shut + ".vdat", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(bitmapdata, exportname + ".vdat", OpenMode.Binary, OpenAccess.Write)
             FilePut(bitmapdata, mod2.rawdatav, 1)
             FileClose(bitmapdata)
         End If
@@ -516,19 +516,19 @@ Partial Public Class Form1
         ' other types.
         If bitmapout = 0 Then
             rawdata = FreeFile()
-            FileOpen(rawdata, shut + ".data", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(rawdata, exportname + ".data", OpenMode.Binary, OpenAccess.Write)
             FilePut(rawdata, meta, 1)
             FileClose(rawdata)
         End If
 
         rawdata = FreeFile()
-        FileOpen(rawdata, shut + ".datx", OpenMode.Binary, OpenAccess.Write)
+        FileOpen(rawdata, exportname + ".datx", OpenMode.Binary, OpenAccess.Write)
         FilePut(rawdata, magic, 1)
         FileClose(rawdata)
 
         If rawout = 1 Then
             rawdata = FreeFile()
-            FileOpen(rawdata, shut + ".rdat", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(rawdata, exportname + ".rdat", OpenMode.Binary, OpenAccess.Write)
             FilePut(rawdata, snd.rawdata, 1)
             FileClose(rawdata)
         End If
@@ -536,7 +536,7 @@ Partial Public Class Form1
         ' Types 1 and 2 share the .rdat name but take their bytes from different sources.
         If logicout = 1 Then
             rawdata = FreeFile()
-            FileOpen(rawdata, shut + ".rdat", OpenMode.Binary, OpenAccess.Write)
+            FileOpen(rawdata, exportname + ".rdat", OpenMode.Binary, OpenAccess.Write)
             FilePut(rawdata, bitmap.rawdata, 1)
             FileClose(rawdata)
         End If

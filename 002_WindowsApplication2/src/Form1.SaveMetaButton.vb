@@ -9,7 +9,7 @@ Partial Public Class Form1
     Dim dependxcount As Object
     Dim dependcount As Object
 
-    Dim ige As Object
+    Dim selectedtag As Object
     Dim tagcount1 As Object
 
     Friend WithEvents recursive As System.Windows.Forms.CheckBox
@@ -30,7 +30,7 @@ Partial Public Class Form1
             k = 0
 
             Dim taginst As Object
-            taginst = this.tag(ige)
+            taginst = this.tag(selectedtag)
 
 
             Dim l As Object
@@ -81,7 +81,7 @@ Partial Public Class Form1
                 aretags = 6
             End If
 
-            filename = this.name(ige)
+            filename = this.name(selectedtag)
 
 
             ' Backslashes become dots so the item path fits in one file name. The last character

@@ -19,7 +19,7 @@ Partial Public Class Form1
         metasize1 = Val(metasize.Text)
         Dim mapdirectory, mapdirectory2, pathcopy As Object
         mapdirectory = ""
-        mapdirectory2 = this.tag(ige)
+        mapdirectory2 = this.tag(selectedtag)
 
         OpenFileDialog2.FileName = ""
         poop = OpenFileDialog2.ShowDialog

@@ -23,7 +23,7 @@ Inherits System.Windows.Forms.Form
     Dim showdepend As Boolean
     Dim showlone As Boolean
 	Dim bsp As bspmain
-    Dim identxx() As Object
+    Dim identbytes() As Object
     Dim map As mapinfo
     Dim tagtypecount
 	Public Function openfile()
@@ -55,24 +55,24 @@ Inherits System.Windows.Forms.Form
             ' leaves them disabled.
             disable()
             ' The parent's first four characters are the type code. Matching on name and type
-            ' together separates tags that share a name across types. With no match, ige stays 0
+            ' together separates tags that share a name across types. With no match, selectedtag stays 0
             ' and the first tag is shown.
             ab = Mid(TreeView1.SelectedNode.Parent.Text, 1, 4)
             ListBox1.Items.Clear()
             tagtype1.Enabled = True
             tagtype2.Enabled = True
             tagtype3.Enabled = True
-            ige = 0
+            selectedtag = 0
             For ax = 0 To tagcount1 - 1
-                If this.name(ax) = x And this.tag(ax) = ab Then ige = ax : Exit For
+                If this.name(ax) = x And this.tag(ax) = ab Then selectedtag = ax : Exit For
             Next ax
-            namebox.Text = this.name(ige)
+            namebox.Text = this.name(selectedtag)
             ' An edit to the name cannot make it longer than the stored one.
             namebox.MaxLength = Len(namebox.Text)
-            offset.Text = Hex(this.offset(ige))
-            ident.Text = this.ident(ige)
+            offset.Text = Hex(this.offset(selectedtag))
+            ident.Text = this.ident(selectedtag)
             az = 0
-            ' az is the first tag with this ident. With duplicate idents it can differ from ige,
+            ' az is the first tag with this ident. With duplicate idents it can differ from selectedtag,
             ' and the az row's fulltag and size are what get used.
             For ax = 0 To tagcount1 - 1
                 If this.ident(ax) = ident.Text Then az = ax : Exit For
@@ -85,10 +85,10 @@ Inherits System.Windows.Forms.Form
             ident1xx(2) = Mid(ident.Text, 5, 2)
             ident1xx(3) = Mid(ident.Text, 7, 2)
 
-            identxx(0) = Convert.ToInt64(ident1xx(0), 16)
-            identxx(1) = Convert.ToInt64(ident1xx(1), 16)
-            identxx(2) = Convert.ToInt64(ident1xx(2), 16)
-            identxx(3) = Convert.ToInt64(ident1xx(3), 16)
+            identbytes(0) = Convert.ToInt64(ident1xx(0), 16)
+            identbytes(1) = Convert.ToInt64(ident1xx(1), 16)
+            identbytes(2) = Convert.ToInt64(ident1xx(2), 16)
+            identbytes(3) = Convert.ToInt64(ident1xx(3), 16)
             Dim snda, bitmap, modeld, bspd, mod2d
             z = 0
             snda = 0 : bitmap = 0 : modeld = 0 : bspd = 0 : mod2d = 0
@@ -156,7 +156,7 @@ Inherits System.Windows.Forms.Form
             rawdata2.Text = 0
             ' The offset box is hex text, so it is turned back into a number for the loaders.
             aa = Convert.ToInt64(offset.Text, 16)
-            ' When the az size is not positive, the ige row's size is used instead.
+            ' When the az size is not positive, the selectedtag row's size is used instead.
             If this.size(az) > 0 Then
                 metasize.Text = this.size(az)
                 If this.size(az) > 0 Then
@@ -190,37 +190,37 @@ Inherits System.Windows.Forms.Form
                     z = az
                 End If
             Else
-                metasize.Text = this.size(ige)
-                If this.size(ige) > 0 Then
+                metasize.Text = this.size(selectedtag)
+                If this.size(selectedtag) > 0 Then
                     If map.version = "0500" Then
-                        metaloader(aa, this.size(ige))
-                        If showdepend = True Then checkdepend(this.size(ige))
-                        If showlone = True Then checkloneids(this.size(ige))
-                        metasize.Text = this.size(ige)
+                        metaloader(aa, this.size(selectedtag))
+                        If showdepend = True Then checkdepend(this.size(selectedtag))
+                        If showlone = True Then checkloneids(this.size(selectedtag))
+                        metasize.Text = this.size(selectedtag)
                         If snda = 1 Then
-                            checkreflexives(aa, this.size(ige))
-                            sounddata(this.size(ige))
+                            checkreflexives(aa, this.size(selectedtag))
+                            sounddata(this.size(selectedtag))
                         End If
                         If bitmap = 1 Then
-                            checkreflexives(aa, this.size(ige))
-                            bitmapdata(this.size(ige))
+                            checkreflexives(aa, this.size(selectedtag))
+                            bitmapdata(this.size(selectedtag))
                         End If
                         If modeld = 1 Then
-                            checkreflexives(aa, this.size(ige))
-                            modeldata(aa, this.size(ige))
+                            checkreflexives(aa, this.size(selectedtag))
+                            modeldata(aa, this.size(selectedtag))
                         End If
                     ElseIf bitmap = 0 Then
-                        metaloader(aa, this.size(ige))
+                        metaloader(aa, this.size(selectedtag))
                         If mod2d = 1 Then
-                            checkreflexives(aa, this.size(ige))
-                            modeldata2(aa, this.size(ige))
+                            checkreflexives(aa, this.size(selectedtag))
+                            modeldata2(aa, this.size(selectedtag))
                         End If
                         ' In this branch dependency checks run after modeldata2, not before as in
                         ' the az branch.
-                        If showdepend = True Then checkdepend(this.size(ige))
-                        If showlone = True Then checkloneids(this.size(ige))
+                        If showdepend = True Then checkdepend(this.size(selectedtag))
+                        If showlone = True Then checkloneids(this.size(selectedtag))
                     End If
-                    z = ige
+                    z = selectedtag
                 End If
             End If
             enable()
