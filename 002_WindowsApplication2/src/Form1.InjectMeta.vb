@@ -9,10 +9,10 @@ Partial Public Class Form1
         ' Nothing, which late binding treats as 0.
         Dim h12, numstructs2, t, i, skipmeta, skiproom, x1, startofdstskins, sonode, newstru, z, vx, h2, r, count, h1 As Object
         Dim bytewrite191() As Byte
-        Dim gug, h4, si, h5, h6, er, mapp, diffskin, hz, h7, eb, diffbit, h8, h9, h10, hz2, sx, sy, count2, destskinend, giparaw, nodeix, deac, tyr, wi, wn, h11 As Object
+        Dim nulledout, h4, si, h5, h6, er, mapp, diffskin, hz, h7, eb, diffbit, h8, h9, h10, hz2, sx, sy, count2, destskinend, giparaw, nodeix, deac, tyr, wi, wn, h11 As Object
         Dim fnum2, fnum1, fsize2, fsize1, bitraw, bitraw2 As Object
         Dim injectraw7 As Object = 0
-        Dim iddd, srcstructs, dststructs, newtag, newname, injectstrip9, injectstrip11, slowstx2, magictemp71, w5, wz, injectraw5, spc, moe, ere, quarter, srcmetasize, zq, maskinfo, metasizeval, cha, betty, zd, magictemp24 As Object
+        Dim iddd, srcstructs, dststructs, newtag, newname, injectstrip9, injectstrip11, slowstx2, magictemp71, w5, wz, injectraw5, spc, moe, ere, quarter, srcmetasize, zq, maskinfo, metasizeval, cha, highestoffset2, highestoffset, magictemp24 As Object
         Dim injectraw As Object = 0
         bitraw = 0
         injectraw5 = 0
@@ -26,7 +26,7 @@ Partial Public Class Form1
         Dim magictemp37a, magictemp43, injectstrip10, vertsize, vertsizes As Object
         Dim sourcefile As Object = ""
         If Len(offset.Text) > 0 Then
-            Dim jabber, magictemp5 As Object
+            Dim pointerloop, magictemp5 As Object
             Dim indexing() As Object
             Dim magictemp53 As Object
             Dim bytewrite15() As Byte
@@ -47,7 +47,7 @@ Partial Public Class Form1
             Dim magictemp3a, magictemp3b, data, magictemp3al, magictemp3c, magictemp3, magictemp37, namestatus As Object
             Dim indexingx() As Object
             Dim metaoffset As Object = Convert.ToInt64(offset.Text, 16)
-            Dim jammy As Object
+            Dim structlistfound As Object
             Dim skinaddy(), skinsource() As Object
             Dim magicm As Object
             Dim bytewrite4(), bytewrite5() As Byte
@@ -55,17 +55,16 @@ Partial Public Class Form1
             ' This is the class of the tag selected in the map, and it is compared with mode
             ' below.
             Dim currentid As Object = this.tag(selectedtag)
-            Dim filename2, answerx, injectsnd, injectbit, injectraw4, injectraw8, injectraw6, tempchecker, muta As Object
+            Dim filename2, answerx, injectsnd, injectbit, injectraw4, injectraw8, injectraw6, chosentag, reportline As Object
             Dim injectstrip() As Object
             Dim tempnumstructs As Object
             Dim injectstrip2() As Object
             Dim file5 As FileStream
-            Dim tempcca, bah5, bah7 As Object
+            Dim newident, fieldstart, istagref As Object
             Dim stream5 As StreamReader
-            Dim bah, bah6 As Object
-            Dim injectstrip5(), injectstrip6(), injectstrip7() As Object
-            Dim bah3, bah4, bah12, bah10, bah11, gg, bytewriteyeah As Object
-            Dim bytewrite16() As Byte
+            Dim answercount As Object
+            Dim answernames(), answerclasses(), answertags() As Object
+            Dim linekind, lineinfo, refname, refoffset, refclass, foundident As Object
             Dim magictemp2, dstskinaddy, magictemp, magic2 As Object
             Dim bytewrite() As Byte
             Dim magictemp22, magictemp38, magictemp23, magictemp39, injectsizeeof As Object
@@ -97,24 +96,24 @@ Partial Public Class Form1
             Dim bytewrite29() As Byte
             Dim injectstrip14(), injectstrip16() As Object
             Dim filename1x As Integer
-            Dim tyt2, setvert, rrr, headdiff, goiter As Object
+            Dim tyt2, setvert, rrr, headdiff As Object
             Dim bytewrite67(), bytewrite68() As Byte
             Dim slowstx3 As Object
             Dim bytewrite22(), bytewrite23(), bytewrite6() As Byte
             Dim injectstrip15() As Object
             Dim bytewrite66() As Byte
             Dim magictemp72() As Object
-            Dim okra, sudolastaddy, rutabaga, anton, p2, nodecount2 As Object
+            Dim writeoffset, vertexstructoffset, indexstructoffset, offsetsum, p2, nodecount2 As Object
             Dim wy() As Object
-            Dim waffle, mod3, mhandlesize6 As Object
+            Dim targetoffset, mod3, mhandlesize6 As Object
             Dim indextemp3() As Object
             Dim pp, kh, moe2, ee, ee2, kkr2, kkr As Object
             Dim dstsource(), dstaddy() As Object
-            Dim smash, gg2, purnk As Object
+            Dim reversestruct As Object
             Dim bytewrite11(), bytewrite26() As Byte
             Dim tyt, d, structid, headoff As Object
             Dim injectstrip13() As Object
-            Dim abortit, stepper, bugga, headextend As Object
+            Dim abortit, stepper, headextend As Object
             Dim bytewrite56(), bytewrite57() As Byte
             Dim injectstrip12(), vertaddy() As Object
             Dim vertsize2 As Object
@@ -122,7 +121,7 @@ Partial Public Class Form1
             Dim vertsizes2() As Object
             Dim dayzx, skinoko, structaddr, magictemp40, structaddr2, magictemp41, ew, magictemp42, magic3, structaddr3, magictemp44, structaddr4, magictemp45, ew2, vertoff, magictemp46 As Object
             Dim gre As Long
-            Dim magictemp47, vertoff2, piglet, tag6 As Object
+            Dim magictemp47, vertoff2, indexoffsetstring, tag6 As Object
             Dim gre2 As Long
             Dim tag7, tag8 As Object
 
@@ -323,44 +322,43 @@ nobck:
                 'read the dependency list and fix up every tag reference
                 file5 = New FileStream(filename2, FileMode.OpenOrCreate)
                 stream5 = New StreamReader(file5)
-                bah = 0
-                bah5 = 0
-                bah7 = 0
-                ReDim injectstrip5(5000)
-                ReDim injectstrip6(5000)
-                bah6 = 0
-                ReDim injectstrip7(5000)
+                fieldstart = 0
+                istagref = 0
+                ReDim answernames(5000)
+                ReDim answerclasses(5000)
+                answercount = 0
+                ReDim answertags(5000)
                 ReDim injectstrip(5000)
                 ReDim injectstrip2(5000)
                 tempnumstructs = 0
-                tempcca = ""
-                tempchecker = -1
+                newident = ""
+                chosentag = -1
                 Do
-                    tempcca = ""
-                    muta = stream5.ReadLine
-                    If muta Is Nothing Then
+                    newident = ""
+                    reportline = stream5.ReadLine
+                    If reportline Is Nothing Then
                         Exit Do
                     End If
                     ' begin identify element type (dependency or tag) by first 4 characters
-                    bah3 = Mid(muta, 1, 4)
+                    linekind = Mid(reportline, 1, 4)
                     ' Lines starting with Depe are dependencies and have a 15-character
                     ' prefix. Every other line is a tag reference with a 12-character prefix.
-                    ' bah7 records the kind: 0 for a dependency, 1 for a tag reference.
-                    If bah3 = "Depe" Then
-                        bah5 = 15
-                        bah7 = 0
+                    ' istagref records the kind: 0 for a dependency, 1 for a tag reference.
+                    If linekind = "Depe" Then
+                        fieldstart = 15
+                        istagref = 0
                     Else
-                        bah5 = 12
-                        bah7 = 1
+                        fieldstart = 12
+                        istagref = 1
                     End If
                     ' begin parse substring after identifier for the element info
-                    bah4 = Mid(muta, bah5 + 1, Len(muta) - bah5)
+                    lineinfo = Mid(reportline, fieldstart + 1, Len(reportline) - fieldstart)
                     ' Finds the first dash in the first ten characters after the prefix. If
-                    ' there is none, z ends at 11 and bah5 keeps the prefix length, so the
+                    ' there is none, z ends at 11 and fieldstart keeps the prefix length, so the
                     ' fields below are cut at those positions instead.
                     For z = 1 To 10
-                        If Mid(bah4, z, 1) = "-" Then
-                            bah5 = z + 1
+                        If Mid(lineinfo, z, 1) = "-" Then
+                            fieldstart = z + 1
                             Exit For
                         End If
                     Next z
@@ -368,73 +366,70 @@ nobck:
                     ' Example: "1234 - bitm - levels\a" gives offset 1234, class bitm and name
                     ' levels\a. The offset stays a string and becomes a number through late
                     ' binding when it is added to below.
-                    bah10 = Mid(bah4, 1, z - 2)
-                    bah11 = Mid(bah4, bah5 + 1, 4)
-                    bah12 = Trim(Mid(bah4, bah5 + 7, Len(bah4)))
+                    refoffset = Mid(lineinfo, 1, z - 2)
+                    refclass = Mid(lineinfo, fieldstart + 1, 4)
+                    refname = Trim(Mid(lineinfo, fieldstart + 7, Len(lineinfo)))
 
                     'skip dependencies that are nulled out or unknown
-                    If bah12 <> "Nulled Out" And bah12 <> "Unknown Dependency" Then
-                        gg = 0
+                    If refname <> "Nulled Out" And refname <> "Unknown Dependency" Then
                         For i = 0 To map.tagcount - 1
                             ' Both the name and the class must match, and the first matching
                             ' tag is used.
-                            If this.name(i) = bah12 And this.tag(i) = bah11 Then
-                                bytewriteyeah = this.ident(i)
-                                ReDim bytewrite16(3)
-                                gg = 1
+                            If this.name(i) = refname And this.tag(i) = refclass Then
+                                foundident = this.ident(i)
                                 ' A dependency gets the ident at +12..+15 and keeps its class
                                 ' bytes, while a tag reference gets it at +0..+3. The ident
                                 ' string's digit pairs are written in the order they appear.
-                                If bah7 = 0 Then
-                                    meta(bah10 + 12) = Convert.ToInt64(Mid(bytewriteyeah, 1, 2), 16)
-                                    meta(bah10 + 13) = Convert.ToInt64(Mid(bytewriteyeah, 3, 2), 16)
-                                    meta(bah10 + 14) = Convert.ToInt64(Mid(bytewriteyeah, 5, 2), 16)
-                                    meta(bah10 + 15) = Convert.ToInt64(Mid(bytewriteyeah, 7, 2), 16)
+                                If istagref = 0 Then
+                                    meta(refoffset + 12) = Convert.ToInt64(Mid(foundident, 1, 2), 16)
+                                    meta(refoffset + 13) = Convert.ToInt64(Mid(foundident, 3, 2), 16)
+                                    meta(refoffset + 14) = Convert.ToInt64(Mid(foundident, 5, 2), 16)
+                                    meta(refoffset + 15) = Convert.ToInt64(Mid(foundident, 7, 2), 16)
                                 Else
-                                    meta(bah10 + 0) = Convert.ToInt64(Mid(bytewriteyeah, 1, 2), 16)
-                                    meta(bah10 + 1) = Convert.ToInt64(Mid(bytewriteyeah, 3, 2), 16)
-                                    meta(bah10 + 2) = Convert.ToInt64(Mid(bytewriteyeah, 5, 2), 16)
-                                    meta(bah10 + 3) = Convert.ToInt64(Mid(bytewriteyeah, 7, 2), 16)
+                                    meta(refoffset + 0) = Convert.ToInt64(Mid(foundident, 1, 2), 16)
+                                    meta(refoffset + 1) = Convert.ToInt64(Mid(foundident, 3, 2), 16)
+                                    meta(refoffset + 2) = Convert.ToInt64(Mid(foundident, 5, 2), 16)
+                                    meta(refoffset + 3) = Convert.ToInt64(Mid(foundident, 7, 2), 16)
                                 End If
                                 GoTo egress
                             End If
                         Next i
                         If askto.Checked = True Then
-                            tempchecker = -1
+                            chosentag = -1
                             For t = 0 To tempnumstructs - 1
-                                If bah12 = injectstrip(t) And bah11 = injectstrip2(t) Then
-                                    If bah7 <> 1 Then
+                                If refname = injectstrip(t) And refclass = injectstrip2(t) Then
+                                    If istagref <> 1 Then
                                         GoTo egress
                                     End If
-                                    meta(bah10 + 0) = Convert.ToInt64("58", 16)
-                                    meta(bah10 + 1) = Convert.ToInt64("58", 16)
-                                    meta(bah10 + 2) = Convert.ToInt64("58", 16)
-                                    meta(bah10 + 3) = Convert.ToInt64("58", 16)
+                                    meta(refoffset + 0) = Convert.ToInt64("58", 16)
+                                    meta(refoffset + 1) = Convert.ToInt64("58", 16)
+                                    meta(refoffset + 2) = Convert.ToInt64("58", 16)
+                                    meta(refoffset + 3) = Convert.ToInt64("58", 16)
                                     GoTo egress
                                 End If
                             Next t
                             'reuse an earlier answer for the same missing dependency
-                            For t = 0 To bah6 - 1
+                            For t = 0 To answercount - 1
                                 ' Reuses an answer stored earlier in this run. A stored -1,
                                 ' from a Nulled Out choice or a name that was not found, is
                                 ' replayed as FFFFFFFF.
-                                If bah12 = injectstrip5(t) And bah11 = injectstrip6(t) Then
-                                    If injectstrip7(t) = -1 Then
-                                        tempcca = "FFFFFFFF"
-                                        gug = 1
+                                If refname = answernames(t) And refclass = answerclasses(t) Then
+                                    If answertags(t) = -1 Then
+                                        newident = "FFFFFFFF"
+                                        nulledout = 1
                                     Else
-                                        tempcca = this.ident(injectstrip7(t))
-                                        gug = 0
+                                        newident = this.ident(answertags(t))
+                                        nulledout = 0
                                     End If
-                                    tempchecker = injectstrip7(t)
+                                    chosentag = answertags(t)
                                     GoTo egression
                                 End If
                             Next t
                             f5.CheckBox1.Checked = True
                             f5.CheckBox2.Checked = True
-                            If f5.tagtypex.FindString(bah11) >= 0 Then f5.tagtypex.SelectedIndex = f5.tagtypex.FindString(bah11)
+                            If f5.tagtypex.FindString(refclass) >= 0 Then f5.tagtypex.SelectedIndex = f5.tagtypex.FindString(refclass)
                             f5.Show()
-                            f5.missingname.Text = bah11 & " - " & bah12
+                            f5.missingname.Text = refclass & " - " & refname
                             ' Keeps the message pump running so f5 can be used, and stays here
                             ' until f5 is hidden.
                             Do Until f5.Visible = False
@@ -446,18 +441,18 @@ nobck:
                             End If
                             newtag = f5.tagtypex.Text
                             newname = f5.tagtypex2.Text
-                            gug = 0
-                            ' If the chosen name is not found, tempcca stays empty and
-                            ' tempchecker stays -1. A tag reference then gets the 0x58 fill
+                            nulledout = 0
+                            ' If the chosen name is not found, newident stays empty and
+                            ' chosentag stays -1. A tag reference then gets the 0x58 fill
                             ' and a dependency is left unchanged.
                             If newname = "Nulled Out" Then
-                                tempcca = "FFFFFFFF"
-                                gug = 1
+                                newident = "FFFFFFFF"
+                                nulledout = 1
                             Else
                                 For x1 = 0 To map.tagcount - 1
                                     If this.tag(x1) = newtag And this.name(x1) = newname Then
-                                        tempcca = this.ident(x1)
-                                        tempchecker = x1
+                                        newident = this.ident(x1)
+                                        chosentag = x1
                                         Exit For
                                     End If
                                 Next x1
@@ -466,59 +461,59 @@ nobck:
                             ' with the same class and name skip the dialog. Each list holds
                             ' 5001 entries.
                             If f5.CheckBox1.Checked = True Then
-                                injectstrip6(bah6) = bah11
-                                injectstrip5(bah6) = bah12
-                                injectstrip7(bah6) = tempchecker
-                                bah6 = bah6 + 1
+                                answerclasses(answercount) = refclass
+                                answernames(answercount) = refname
+                                answertags(answercount) = chosentag
+                                answercount = answercount + 1
                             End If
 egression:
                             'begin 4byte insert scope into meta
-                            If bah7 = 1 Then ' for tag reference
-                                If tempcca = "" Or tempcca = "FFFFFFFF" Then
-                                    meta(bah10 + 0) = Convert.ToInt64("58", 16)
-                                    meta(bah10 + 1) = Convert.ToInt64("58", 16)
-                                    meta(bah10 + 2) = Convert.ToInt64("58", 16)
-                                    meta(bah10 + 3) = Convert.ToInt64("58", 16)
+                            If istagref = 1 Then ' for tag reference
+                                If newident = "" Or newident = "FFFFFFFF" Then
+                                    meta(refoffset + 0) = Convert.ToInt64("58", 16)
+                                    meta(refoffset + 1) = Convert.ToInt64("58", 16)
+                                    meta(refoffset + 2) = Convert.ToInt64("58", 16)
+                                    meta(refoffset + 3) = Convert.ToInt64("58", 16)
                                 Else
-                                    meta(bah10 + 0) = Convert.ToInt64(Mid(tempcca, 1, 2), 16)
-                                    meta(bah10 + 1) = Convert.ToInt64(Mid(tempcca, 3, 2), 16)
-                                    meta(bah10 + 2) = Convert.ToInt64(Mid(tempcca, 5, 2), 16)
-                                    meta(bah10 + 3) = Convert.ToInt64(Mid(tempcca, 7, 2), 16)
+                                    meta(refoffset + 0) = Convert.ToInt64(Mid(newident, 1, 2), 16)
+                                    meta(refoffset + 1) = Convert.ToInt64(Mid(newident, 3, 2), 16)
+                                    meta(refoffset + 2) = Convert.ToInt64(Mid(newident, 5, 2), 16)
+                                    meta(refoffset + 3) = Convert.ToInt64(Mid(newident, 7, 2), 16)
                                 End If
-                            ElseIf tempcca <> "" Then ' if dependency was changed
+                            ElseIf newident <> "" Then ' if dependency was changed
                                 ' A replaced dependency gets the new tag's class written
                                 ' reversed, e.g. bitm as m, t, i, b, the same order the header
                                 ' class is read in, and the ident at +12. For Nulled Out only
                                 ' the +12 ident becomes FF FF FF FF, and the class bytes stay
                                 ' as they were.
-                                If gug = 0 Then
-                                    meta(bah10 + 0) = Val(Asc(Mid(this.tag(tempchecker), 4, 1)))
-                                    meta(bah10 + 1) = Val(Asc(Mid(this.tag(tempchecker), 3, 1)))
-                                    meta(bah10 + 2) = Val(Asc(Mid(this.tag(tempchecker), 2, 1)))
-                                    meta(bah10 + 3) = Val(Asc(Mid(this.tag(tempchecker), 1, 1)))
-                                    meta(bah10 + 0 + 12) = Convert.ToInt64(Mid(tempcca, 1, 2), 16)
-                                    meta(bah10 + 1 + 12) = Convert.ToInt64(Mid(tempcca, 3, 2), 16)
-                                    meta(bah10 + 2 + 12) = Convert.ToInt64(Mid(tempcca, 5, 2), 16)
-                                    meta(bah10 + 3 + 12) = Convert.ToInt64(Mid(tempcca, 7, 2), 16)
+                                If nulledout = 0 Then
+                                    meta(refoffset + 0) = Val(Asc(Mid(this.tag(chosentag), 4, 1)))
+                                    meta(refoffset + 1) = Val(Asc(Mid(this.tag(chosentag), 3, 1)))
+                                    meta(refoffset + 2) = Val(Asc(Mid(this.tag(chosentag), 2, 1)))
+                                    meta(refoffset + 3) = Val(Asc(Mid(this.tag(chosentag), 1, 1)))
+                                    meta(refoffset + 0 + 12) = Convert.ToInt64(Mid(newident, 1, 2), 16)
+                                    meta(refoffset + 1 + 12) = Convert.ToInt64(Mid(newident, 3, 2), 16)
+                                    meta(refoffset + 2 + 12) = Convert.ToInt64(Mid(newident, 5, 2), 16)
+                                    meta(refoffset + 3 + 12) = Convert.ToInt64(Mid(newident, 7, 2), 16)
                                 Else
-                                    meta(bah10 + 0 + 12) = Convert.ToInt64(Mid(tempcca, 1, 2), 16)
-                                    meta(bah10 + 1 + 12) = Convert.ToInt64(Mid(tempcca, 3, 2), 16)
-                                    meta(bah10 + 2 + 12) = Convert.ToInt64(Mid(tempcca, 5, 2), 16)
-                                    meta(bah10 + 3 + 12) = Convert.ToInt64(Mid(tempcca, 7, 2), 16)
+                                    meta(refoffset + 0 + 12) = Convert.ToInt64(Mid(newident, 1, 2), 16)
+                                    meta(refoffset + 1 + 12) = Convert.ToInt64(Mid(newident, 3, 2), 16)
+                                    meta(refoffset + 2 + 12) = Convert.ToInt64(Mid(newident, 5, 2), 16)
+                                    meta(refoffset + 3 + 12) = Convert.ToInt64(Mid(newident, 7, 2), 16)
                                 End If
                             End If
                             'end 4byte insert scope into meta
-                        ElseIf bah7 = 1 Then ' tag reference not found in the map
+                        ElseIf istagref = 1 Then ' tag reference not found in the map
                             ' With askto cleared, a missing tag reference gets the 0x58 fill
                             ' and a missing dependency keeps its exported bytes.
-                            meta(bah10 + 0) = Convert.ToInt64("58", 16)
-                            meta(bah10 + 1) = Convert.ToInt64("58", 16)
-                            meta(bah10 + 2) = Convert.ToInt64("58", 16)
-                            meta(bah10 + 3) = Convert.ToInt64("58", 16)
+                            meta(refoffset + 0) = Convert.ToInt64("58", 16)
+                            meta(refoffset + 1) = Convert.ToInt64("58", 16)
+                            meta(refoffset + 2) = Convert.ToInt64("58", 16)
+                            meta(refoffset + 3) = Convert.ToInt64("58", 16)
                         End If
                     End If
 egress:
-                Loop Until IsNothing(muta)
+                Loop Until IsNothing(reportline)
                 stream5.Close()
                 file5.Close()
             End If
@@ -533,7 +528,7 @@ egress:
             'adjust every pointer in the meta to its new memory address
             ReDim skinaddy(5000)
             ReDim skinsource(5000)
-            jammy = 0
+            structlistfound = 0
             ' Scans the meta one little-endian dword at a time from the second dword on, so r
             ' * 4 - 4 is never negative. A dword counts as a pointer when its top byte is
             ' 0x80, 0x81, 0x40 or 0x41, and the dword before it has a zero top byte and a
@@ -572,15 +567,15 @@ egress:
                             ' the block the first pointer targets decides where the structure
                             ' list is. Normally the targets of recorded pointers 2 and 3 are
                             ' used, counting from zero, but 3 and 4 are used when that pointer
-                            ' is the sixth one. jammy is set to 1, so this runs only once.
-                            If injectraw5 = 1 And jammy = 0 Then
+                            ' is the sixth one. structlistfound is set to 1, so this runs only once.
+                            If injectraw5 = 1 And structlistfound = 0 Then
                                 For si = 0 To CInt(count)
                                     If skinaddy(si) > skinsource(0) Then
                                         If si = 5 Then
                                             iddd = si
                                             startofsrcskins = skinsource(3)
                                             startofdstskins = skinsource(4)
-                                            jammy = 1
+                                            structlistfound = 1
                                             ' The dword at +0x28 of that block is read
                                             ' little-endian and made meta-relative the same way
                                             ' as any pointer. startofdstskins keeps the other
@@ -604,7 +599,7 @@ egress:
                                         iddd = si
                                         startofsrcskins = skinsource(2)
                                         startofdstskins = skinsource(3)
-                                        jammy = 1
+                                        structlistfound = 1
                                         indexingx(0) = Hex(meta(startofsrcskins + &H2B))
                                         indexingx(1) = Hex(meta(startofsrcskins + &H2A))
                                         indexingx(2) = Hex(meta(startofsrcskins + &H29))
@@ -639,14 +634,14 @@ egress:
                                 ' Once the structure list has been found, pointers at or past
                                 ' its start are left alone; the model block further down sets
                                 ' those fields itself.
-                                If jammy = 1 And r * 4 < startofsrcskins Then
+                                If structlistfound = 1 And r * 4 < startofsrcskins Then
                                     meta(r * 4) = bytewrite(0)
                                     meta(r * 4 + 1) = bytewrite(1)
                                     meta(r * 4 + 2) = bytewrite(2)
                                     meta(r * 4 + 3) = bytewrite(3)
                                     count = count + 1
                                 End If
-                                If jammy = 0 Then
+                                If structlistfound = 0 Then
                                     meta(r * 4) = bytewrite(0)
                                     meta(r * 4 + 1) = bytewrite(1)
                                     meta(r * 4 + 2) = bytewrite(2)
@@ -660,20 +655,20 @@ egress:
             Next r
 
             '************* inject sound raw data
-            jabber = 0
+            pointerloop = 0
             If injectraw = 1 Then
                 numskins2 = 0
-                jabber = 0
+                pointerloop = 0
                 ReDim injectraw9(0)
                 ' The sound records start at the target of the first recorded pointer that
                 ' sits past the block the first pointer targets. If no pointer qualifies, mapp
                 ' stays 0.
-                For jabber = 0 To count - 1
-                    If skinaddy(jabber) > skinsource(0) And mapp = 0 Then
-                        mapp = skinsource(jabber)
+                For pointerloop = 0 To count - 1
+                    If skinaddy(pointerloop) > skinsource(0) And mapp = 0 Then
+                        mapp = skinsource(pointerloop)
                         Exit For
                     End If
-                Next jabber
+                Next pointerloop
                 ' Everything from mapp to the end of the meta is treated as 124-byte records.
                 cha = mhandlesize2 - mapp
                 spc = cha / 124
@@ -760,7 +755,7 @@ egress:
                 ' The span of raw data is the last offset minus the first plus lastsize, e.g.
                 ' 0x1A00 - 0x1000 + 0x300 = 0xD00. At least one record must have matched, or
                 ' ahh(-1) is read.
-                zd = (ahh(numskins2) - ahh(0)) + lastsize
+                highestoffset = (ahh(numskins2) - ahh(0)) + lastsize
 
                 mhandle3 = FreeFile()
                 FileOpen(mhandle3, filename3v, OpenMode.Binary)
@@ -775,18 +770,18 @@ egress:
                 FileClose(mhandle3)
                 ' Writing in place needs the span to fit within the replaced sound's raw size.
                 ' The EOF path checks room in the map instead.
-                If zd > snd.rawsize And injectraw3 = 0 Then
+                If highestoffset > snd.rawsize And injectraw3 = 0 Then
                     MsgBox("Not enough raw data to overwrite.")
                     Exit Sub
                 End If
 
                 ReDim bw2(3)
                 If injectraw3 = 1 Then
-                    If zd + map.eof > map.mapsize Then
+                    If highestoffset + map.eof > map.mapsize Then
                         MsgBox("This is not enough room to inject the raw data EOF.")
                         Exit Sub
                     End If
-                    ' The new end of file grows by the full raw file length, not by zd, and is
+                    ' The new end of file grows by the full raw file length, not by highestoffset, and is
                     ' stored little-endian.
                     gry = injectsizeeof + mhandlesize3
                     freespace.Text = Str(map.mapsize - gry)
@@ -823,7 +818,7 @@ egress:
             '************* inject bitmap raw data
             If bitraw = 1 Then
                 numskins = 0
-                jabber = 0
+                pointerloop = 0
                 ' Bitmap records start at the target of the second recorded pointer and run to
                 ' the end of the meta in 48-byte steps.
                 ahz = skinsource(1)
@@ -930,8 +925,8 @@ egress:
                 numskins = numskins - 1
                 ' The span of all matched bitmap raw data is computed as for sound, with
                 ' lastsize taken from the last matched record.
-                betty = (ahhc(numskins) - ahhc(0)) + lastsize
-                If betty > bitmap.rawsize And bitraw2 = 0 Then
+                highestoffset2 = (ahhc(numskins) - ahhc(0)) + lastsize
+                If highestoffset2 > bitmap.rawsize And bitraw2 = 0 Then
                     MsgBox("Not enough raw data to overwrite.")
                     Exit Sub
                 End If
@@ -950,7 +945,7 @@ egress:
 
                 ReDim bw3(3)
                 If bitraw2 = 1 Then
-                    If betty + map.eof > map.mapsize Then
+                    If highestoffset2 + map.eof > map.mapsize Then
                         MsgBox("This is not enough room to inject the raw data EOF.")
                         Exit Sub
                     End If
@@ -985,7 +980,7 @@ egress:
 
             '************* inject model raw data
             If injectraw5 = 1 Then
-                jabber = 0
+                pointerloop = 0
                 srcmetasize = maskinfo
                 ReDim indexingx(3)
                 headoff = 0
@@ -994,12 +989,8 @@ egress:
                 headdiff = 0
                 ReDim injectstrip9(5000)
                 ReDim injectstrip10(5000)
-                goiter = 0
-                bugga = 0
                 d = 0
-                purnk = 1
                 ecount = 0
-                gg2 = 0
                 iddd = 0
                 dayzx = 0
                 ' Source structures are 104 bytes each and run from the list start up to the
@@ -1122,7 +1113,7 @@ egress:
                 FileClose(fnum2)
 
                 'read the meta that is being overwritten
-                waffle = Convert.ToInt64(offset.Text, 16)
+                targetoffset = Convert.ToInt64(offset.Text, 16)
                 mod3 = FreeFile()
                 FileOpen(mod3, filename1.Text, OpenMode.Binary)
                 mhandlesize6 = LOF(mod3)
@@ -1134,13 +1125,13 @@ egress:
                     MsgBox("Empty file")
                     Exit Sub
                 End If
-                FileGet(mod3, bytewrite29, waffle + 1)
+                FileGet(mod3, bytewrite29, targetoffset + 1)
                 FileClose(mod3)
 
                 ReDim dstaddy(5000)
                 ReDim dstsource(5000)
                 ' This is the same pointer test as for the source meta, except that the dword
-                ' before must have its top three bytes zero. Subtracting mapmagic and waffle
+                ' before must have its top three bytes zero. Subtracting mapmagic and targetoffset
                 ' makes each target relative to the destination meta.
                 For r = 1 To metasizeval / 4 - 1
                     If Hex(bytewrite29(r * 4 + 3)) = "40" Or Hex(bytewrite29(r * 4 + 3)) = "41" Or Hex(bytewrite29(r * 4 + 3)) = "80" Or Hex(bytewrite29(r * 4 + 3)) = "81" Then
@@ -1155,7 +1146,7 @@ egress:
                                 End If
                             Next h11
                             magictemp42 = indexingx(0) + indexingx(1) + indexingx(2) + indexingx(3)
-                            magic3 = Convert.ToInt64(magictemp42, 16) - mapmagic - waffle
+                            magic3 = Convert.ToInt64(magictemp42, 16) - mapmagic - targetoffset
                             dstaddy(count2) = r * 4
                             dstsource(count2) = magic3
                             count2 = count2 + 1
@@ -1174,12 +1165,12 @@ egress:
                 ReDim injectstrip12(5000)
                 d = 0
                 iddd = 0
-                For jabber = 0 To count2 - 1
+                For pointerloop = 0 To count2 - 1
                     ' The same rule as for the source applies: the targets of recorded
                     ' pointers 2 and 3 are used, or 3 and 4 when the deciding pointer is the
                     ' sixth.
-                    If dstaddy(jabber) > dstsource(0) Then
-                        If jabber = 5 Then
+                    If dstaddy(pointerloop) > dstsource(0) Then
+                        If pointerloop = 5 Then
                             destskinstart = dstsource(3)
                             destskinend = dstsource(4)
                             Exit For
@@ -1188,7 +1179,7 @@ egress:
                         destskinend = dstsource(3)
                         Exit For
                     End If
-                Next jabber
+                Next pointerloop
                 indexingx(0) = Hex(bytewrite29(destskinstart + &H2B))
                 indexingx(1) = Hex(bytewrite29(destskinstart + &H2A))
                 indexingx(2) = Hex(bytewrite29(destskinstart + &H29))
@@ -1202,7 +1193,7 @@ egress:
                 magictemp37a = Convert.ToInt64(magictemp43, 16)
                 ' The dword at +0x28 of that block, made relative to the destination meta, is
                 ' where its structure list starts, and destskinend is where it ends.
-                magictemp24 = magictemp37a - mapmagic - waffle
+                magictemp24 = magictemp37a - mapmagic - targetoffset
                 destskinstart = magictemp24
                 dayzx = 0
                 strucspan = destskinend - destskinstart
@@ -1361,8 +1352,8 @@ egress:
                 'new index addresses for the source structures
                 ReDim indextemp3(3)
                 ReDim injectstrip13(dststructs - 1)
-                anton = 0
-                smash = srcstructs - 1
+                offsetsum = 0
+                reversestruct = srcstructs - 1
                 ReDim injectstrip14(srcstructs - 1)
                 qaz = 0
                 p2 = 0
@@ -1376,13 +1367,13 @@ egress:
                         ' one base + 60 and the first one base + 140. mapmagic is added back
                         ' so the value is stored as an address, and Hex must give eight digits
                         ' for the Mid calls below.
-                        gre = injectstrip11(dststructs - 1) + anton
+                        gre = injectstrip11(dststructs - 1) + offsetsum
                         deac = gre + mapmagic
                         tyr = Hex(deac)
-                        anton = anton + magictemp71(smash)
+                        offsetsum = offsetsum + magictemp71(reversestruct)
                     End If
-                    injectstrip14(smash) = tyr
-                    smash = smash - 1
+                    injectstrip14(reversestruct) = tyr
+                    reversestruct = reversestruct - 1
                 Next hz2
 
                 ReDim injectstrip15(srcstructs - 1)
@@ -1444,11 +1435,11 @@ egress:
                 ' so on. Entries at or past dststructs are not written, and giparaw then
                 ' keeps its previous value.
                 For wi = 0 To srcstructs - 1
-                    piglet = injectstrip14(rrr)
-                    indexingx(0) = Val("&H" & Mid(piglet, 7, 2))
-                    indexingx(1) = Val("&H" & Mid(piglet, 5, 2))
-                    indexingx(2) = Val("&H" & Mid(piglet, 3, 2))
-                    indexingx(3) = Val("&H" & Mid(piglet, 1, 2))
+                    indexoffsetstring = injectstrip14(rrr)
+                    indexingx(0) = Val("&H" & Mid(indexoffsetstring, 7, 2))
+                    indexingx(1) = Val("&H" & Mid(indexoffsetstring, 5, 2))
+                    indexingx(2) = Val("&H" & Mid(indexoffsetstring, 3, 2))
+                    indexingx(3) = Val("&H" & Mid(indexoffsetstring, 1, 2))
                     If wi < dststructs Then
                         bytewrite22(wi * 12 + 4) = indexingx(0)
                         bytewrite22(wi * 12 + 5) = indexingx(1)
@@ -1488,8 +1479,8 @@ egress:
 
                 'new vertex addresses for the source structures
                 ReDim injectstrip16(srcstructs - 1)
-                smash = srcstructs - 1
-                anton = 0
+                reversestruct = srcstructs - 1
+                offsetsum = 0
                 p2 = 0
                 qaz2 = 0
                 ReDim bytewrite26(newstru)
@@ -1500,12 +1491,12 @@ egress:
                         ' the last source structure: injectstrip16(0) is the base itself, and
                         ' injectstrip16(1) is the base plus the last structure's vertsizes,
                         ' e.g. base + 3200 for 100 vertices.
-                        gre2 = vertaddy(0) + anton
+                        gre2 = vertaddy(0) + offsetsum
                         deac = gre2 + mapmagic
-                        anton = anton + vertsizes(smash)
+                        offsetsum = offsetsum + vertsizes(reversestruct)
                     End If
                     injectstrip16(hz2) = deac
-                    smash = smash - 1
+                    reversestruct = reversestruct - 1
                 Next hz2
 
                 skinoko2 = Val(srcstructs) - 1
@@ -1546,18 +1537,18 @@ egress:
                 Next wn
 
                 'write meta, indices, vertices and both tables into the map
-                okra = waffle
+                writeoffset = targetoffset
                 filename1x = FreeFile()
                 FileOpen(filename1x, filename1.Text, OpenMode.Binary, OpenAccess.Write)
-                sudolastaddy = injectstrip12(dststructs - 1)
-                rutabaga = injectstrip15(srcstructs - 1)
-                ' okra and metaoffset both come from offset.Text, so the meta written here is
+                vertexstructoffset = injectstrip12(dststructs - 1)
+                indexstructoffset = injectstrip15(srcstructs - 1)
+                ' writeoffset and metaoffset both come from offset.Text, so the meta written here is
                 ' written again at the same offset, with its padding, once this block ends.
-                FilePut(filename1x, meta, CInt(okra) + 1)
+                FilePut(filename1x, meta, CInt(writeoffset) + 1)
                 FilePut(filename1x, bytewrite67, CInt(injectstrip11(dststructs - 1)) + 1)
                 FilePut(filename1x, bytewrite56, CInt(vertaddy(0)) + 1)
-                FilePut(filename1x, bytewrite22, CInt(rutabaga) + 1)
-                FilePut(filename1x, bytewrite24, CInt(sudolastaddy) + 1)
+                FilePut(filename1x, bytewrite22, CInt(indexstructoffset) + 1)
+                FilePut(filename1x, bytewrite24, CInt(vertexstructoffset) + 1)
                 FileClose(filename1x)
             End If
 
