@@ -43,11 +43,11 @@ Partial Public Class Form1
             Dim tagnoident As Object
             Dim size2 As Object
             Dim tagnoinst As Object
-            Dim something As Object
+            Dim linkedname As Object
             Dim filename As Object
             Dim tagnofilename As Object
             Dim searchforward As Object
-            Dim depened As Object
+            Dim dependindex As Object
             recursiv = 0
             If recursive.Checked = True Then
                 recursiv = 1
@@ -106,52 +106,51 @@ Partial Public Class Form1
             savemeta(offs, size, aretags, op, ids)
             If recursiv = 1 Then
                 ' Both lists hold indexes 0 to 500.
-                Dim dependfilename(500) '501 elements
+                Dim dependsize(500) '501 elements
                 Dim dependoffset(500)
                 Dim current As Object
-                Dim print As Object
+                Dim linkedsize As Object
                 Dim scanned As Object = 0
                 current = 0
                 ' Slot 0 is seeded with the selected meta so the first pass scans its references.
-                ' dependfilename holds sizes, not names.
                 dependoffset(0) = offs
-                dependfilename(0) = size
+                dependsize(0) = size
                 Do
                     ' For bounds are fixed when the pass starts, so each pass scans the entries
                     ' that the pass before added, up to index current.
                     For l = scanned To current
                         offs = dependoffset(l)
-                        print = dependfilename(l)
+                        linkedsize = dependsize(l)
                         'scans dependant tags
-                        metaloader(offs, print)
-                        checkreflexives(offs, print)
-                        checkdepend(print)
-                        checkloneids(print)
+                        metaloader(offs, linkedsize)
+                        checkreflexives(offs, linkedsize)
+                        checkdepend(linkedsize)
+                        checkloneids(linkedsize)
                         ListBox1.Items.Clear()
-                        checkdepend(print)
+                        checkdepend(linkedsize)
 
                         'adds up all dependant tag sizes and tagids
-                        For depened = 0 To dependcount - 1
+                        For dependindex = 0 To dependcount - 1
                             Dim part(3) As Byte
                             Dim parthex(3)
                             Dim partm
                             ' The four bytes at offsets 12 to 15 past each reference form its
                             ' ident, read in stored order and written as uppercase hex. Bytes E1,
                             ' 2, 0, 5 give "E1020005".
-                            part(0) = metaload(depend(depened) + 12)
-                            part(1) = metaload(depend(depened) + 13)
-                            part(2) = metaload(depend(depened) + 14)
-                            part(3) = metaload(depend(depened) + 15)
+                            part(0) = metaload(depend(dependindex) + 12)
+                            part(1) = metaload(depend(dependindex) + 13)
+                            part(2) = metaload(depend(dependindex) + 14)
+                            part(3) = metaload(depend(dependindex) + 15)
                             parthex(0) = Hex(part(0))
                             parthex(1) = Hex(part(1))
                             parthex(2) = Hex(part(2))
                             parthex(3) = Hex(part(3))
-                            Dim gg
-                            For gg = 0 To 3
+                            Dim pair
+                            For pair = 0 To 3
                                 ' Hex drops leading zeros, so each byte is padded to two digits to
                                 ' match the ident text in the index.
-                                If Len(parthex(gg)) < 2 Then parthex(gg) = "0" + parthex(gg)
-                            Next gg
+                                If Len(parthex(pair)) < 2 Then parthex(pair) = "0" + parthex(pair)
+                            Next pair
                             partm = parthex(0) + parthex(1) + parthex(2) + parthex(3)
 
                             k = -1
@@ -170,10 +169,10 @@ Partial Public Class Form1
                                 tagnooffset = Me.this.offset(k)
                                 tagnoident = Me.this.ident(k)
                                 size2 = Me.this.size(k)
-                                something = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(op), "(" & tagnoinst & ") - " & Replace(tagnoname, "\", "."))
+                                linkedname = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(op), "(" & tagnoinst & ") - " & Replace(tagnoname, "\", "."))
                                 ' No dialog is shown for linked items; they go in the chosen folder,
                                 ' named as the selected item is, and the name is read straight back.
-                                SaveFileDialog1.FileName = something
+                                SaveFileDialog1.FileName = linkedname
                                 tagnofilename = SaveFileDialog1.FileName
                                 ' Linked items only get codes 1 to 3, with no map version check,
                                 ' unlike the selected item.
@@ -189,14 +188,14 @@ Partial Public Class Form1
                                 End If
                                 savemeta(tagnooffset, size2, aretags, tagnofilename, tagnoident)
                                 'adds up a list of all the dependant tags' offsets and sizes for main meta looping
-                                dependfilename(current + 1) = size2
+                                dependsize(current + 1) = size2
                                 dependoffset(current + 1) = tagnooffset
 
                                 current = current + 1
 
                             End If
 
-                        Next depened
+                        Next dependindex
                     Next l
                     scanned = l
                 Loop While scanned <= current
@@ -241,10 +240,10 @@ Partial Public Class Form1
                 part2(2) = Hex(metaload(checkdependx * 4 + 14))
                 part2(3) = Hex(metaload(checkdependx * 4 + 15))
 
-                Dim gg
-                For gg = 0 To 3
-                    If Len(part2(gg)) < 2 Then part2(gg) = "0" + part2(gg)
-                Next gg
+                Dim pair
+                For pair = 0 To 3
+                    If Len(part2(pair)) < 2 Then part2(pair) = "0" + part2(pair)
+                Next pair
                 partm2 = part2(0) + part2(1) + part2(2) + part2(3)
                 Dim checkdepend2
                 checkdepend2 = 0

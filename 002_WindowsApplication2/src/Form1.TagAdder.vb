@@ -4,7 +4,7 @@ Partial Public Class Form1
 
     Private Sub MenuItem16_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem16.Click
 
-        Dim temp, ins, neg, offset, hmm, offset2, hmm2, final, datcount2, poop, tagoffsetnum, tagoffsetaddnum, newtagoffsetnum, datcount, datS, datapointershort, datapointervalue, datapointerv, datapointerv2, metasize1, even2, even3, count, int1, i As Object
+        Dim temp, ins, neg, offset, offsethex, offset2, indexpointer, final, datcount2, answer, tagoffsetnum, tagoffsetaddnum, newtagoffsetnum, datcount, datS, datapointershort, datapointervalue, datapointerv, datapointerv2, metasize1, even2, even3, count, int1, i As Object
         Dim mapsize, mapsizenum As Long
         datcount = 0
         temp = 0
@@ -22,8 +22,8 @@ Partial Public Class Form1
         mapdirectory2 = this.tag(selectedtag)
 
         OpenFileDialog2.FileName = ""
-        poop = OpenFileDialog2.ShowDialog
-        If poop = DialogResult.Cancel Then
+        answer = OpenFileDialog2.ShowDialog
+        If answer = DialogResult.Cancel Then
             Exit Sub
         End If
 
@@ -68,38 +68,38 @@ Partial Public Class Form1
         FileGet(mhandle3, ident)
         FileClose(mhandle3)
 
-        Dim poopers2(3), tagoffsetadd, address, tagoffset, lastident, mapagain, mapagain2 As Object
+        Dim hexbytes(3), tagoffsetadd, address, tagoffset, lastident, mapagain, mapagain2 As Object
 
 
-        poopers2(0) = Hex(ident(4))
-        poopers2(1) = Hex(ident(5))
-        poopers2(2) = Hex(ident(6))
-        poopers2(3) = Hex(ident(7))
+        hexbytes(0) = Hex(ident(4))
+        hexbytes(1) = Hex(ident(5))
+        hexbytes(2) = Hex(ident(6))
+        hexbytes(3) = Hex(ident(7))
 
         For count = 0 To 3
             ' Hex drops leading zeros; without padding, bytes 00 01 02 03 would join as "0123"
             ' instead of "00010203".
-            If Len(poopers2(count)) < 2 Then
-                poopers2(count) = ("0") + poopers2(count)
+            If Len(hexbytes(count)) < 2 Then
+                hexbytes(count) = ("0") + hexbytes(count)
             End If
         Next
 
-        tagoffsetadd = poopers2(0) + poopers2(1) + poopers2(2) + poopers2(3)
+        tagoffsetadd = hexbytes(0) + hexbytes(1) + hexbytes(2) + hexbytes(3)
         tagoffsetaddnum = Convert.ToInt64((tagoffsetadd), 16)
 
 
-        poopers2(0) = Hex(ident(0))
-        poopers2(1) = Hex(ident(1))
-        poopers2(2) = Hex(ident(2))
-        poopers2(3) = Hex(ident(3))
+        hexbytes(0) = Hex(ident(0))
+        hexbytes(1) = Hex(ident(1))
+        hexbytes(2) = Hex(ident(2))
+        hexbytes(3) = Hex(ident(3))
 
         For count = 0 To 3
-            If Len(poopers2(count)) < 2 Then
-                poopers2(count) = ("0") + poopers2(count)
+            If Len(hexbytes(count)) < 2 Then
+                hexbytes(count) = ("0") + hexbytes(count)
             End If
         Next
 
-        tagoffset = poopers2(0) + poopers2(1) + poopers2(2) + poopers2(3)
+        tagoffset = hexbytes(0) + hexbytes(1) + hexbytes(2) + hexbytes(3)
         tagoffsetnum = Convert.ToInt64((tagoffset), 16)
         address = Chr(ident(12)) + Chr(ident(13)) + Chr(ident(14)) + Chr(ident(15))
 
@@ -156,28 +156,28 @@ Partial Public Class Form1
 
         ' Adding the magic value turns the file offset into the form stored in the index.
         offset = this.nameoffset(map.tagcount - 1) + Convert.ToInt64(map.magic, 16)
-        hmm = Hex(offset)
+        offsethex = Hex(offset)
 
-        Do While Len(hmm) < 8
-            hmm = ("0") + hmm
+        Do While Len(offsethex) < 8
+            offsethex = ("0") + offsethex
         Loop
 
-        copydata(16) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 7, 2), 16))
-        copydata(17) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 5, 2), 16))
-        copydata(18) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 3, 2), 16))
-        copydata(19) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 1, 2), 16))
+        copydata(16) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 7, 2), 16))
+        copydata(17) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 5, 2), 16))
+        copydata(18) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 3, 2), 16))
+        copydata(19) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 1, 2), 16))
 
         offset = this.offset(map.tagcount - 1) + Convert.ToInt64(map.magic, 16)
-        hmm = Hex(offset)
+        offsethex = Hex(offset)
 
-        Do While Len(hmm) < 8
-            hmm = ("0") + hmm
+        Do While Len(offsethex) < 8
+            offsethex = ("0") + offsethex
         Loop
 
-        copydata(20) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 7, 2), 16))
-        copydata(21) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 5, 2), 16))
-        copydata(22) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 3, 2), 16))
-        copydata(23) = Convert.ToByte(Convert.ToInt64(Mid(hmm, 1, 2), 16))
+        copydata(20) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 7, 2), 16))
+        copydata(21) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 5, 2), 16))
+        copydata(22) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 3, 2), 16))
+        copydata(23) = Convert.ToByte(Convert.ToInt64(Mid(offsethex, 1, 2), 16))
         ' "32" is parsed as hex, so this byte holds 0x32 (50).
         copydata(24) = Convert.ToByte(Convert.ToInt64(CStr(32), 16))
 
@@ -194,8 +194,8 @@ Partial Public Class Form1
         FileGet(mhandle3, metafile)
         ' Pointer at the start of the index is rewritten as magic + tagoffset + tagindexheader −
         ' 32, little-endian.
-        hmm2 = ((Convert.ToInt64(map.magic, 16)) - 32 + (map.tagoffset)) + map.tagindexheader
-        offset2 = Hex(hmm2)
+        indexpointer = ((Convert.ToInt64(map.magic, 16)) - 32 + (map.tagoffset)) + map.tagindexheader
+        offset2 = Hex(indexpointer)
         Do Until Len(offset2) >= 2
             offset2 = ("0") + offset2
         Loop
@@ -222,21 +222,21 @@ Partial Public Class Form1
 
             datcount2 = ((map.tagoffset + map.tagindexheader) + i * 32)
 
-            poopers2(0) = Hex(metafile((datcount2) + 0 + 20))
-            poopers2(1) = Hex(metafile((datcount2) + 1 + 20))
-            poopers2(2) = Hex(metafile((datcount2) + 2 + 20))
-            poopers2(3) = Hex(metafile((datcount2) + 3 + 20))
+            hexbytes(0) = Hex(metafile((datcount2) + 0 + 20))
+            hexbytes(1) = Hex(metafile((datcount2) + 1 + 20))
+            hexbytes(2) = Hex(metafile((datcount2) + 2 + 20))
+            hexbytes(3) = Hex(metafile((datcount2) + 3 + 20))
 
             For int1 = 0 To 3
-                If Len(poopers2(int1)) < 2 Then
-                    poopers2(int1) = ("0") + poopers2(int1)
+                If Len(hexbytes(int1)) < 2 Then
+                    hexbytes(int1) = ("0") + hexbytes(int1)
                 End If
             Next
 
 
             ' Joining the bytes in reverse order reads them as little-endian; bytes 10 00 44 40
             ' give 0x40440010, plus 32 gives 0x40440030, written back as 30 00 44 40.
-            even2 = Convert.ToInt64(((poopers2(3) + poopers2(2) + poopers2(1) + poopers2(0))), 16)
+            even2 = Convert.ToInt64(((hexbytes(3) + hexbytes(2) + hexbytes(1) + hexbytes(0))), 16)
             even2 = even2 + 32
 
 
@@ -245,20 +245,20 @@ Partial Public Class Form1
                 mapagain = ("0") + mapagain
             Loop
 
-            poopers2(0) = Hex(metafile((datcount2) + 0 + 24))
-            poopers2(1) = Hex(metafile((datcount2) + 1 + 24))
-            poopers2(2) = Hex(metafile((datcount2) + 2 + 24))
-            poopers2(3) = Hex(metafile((datcount2) + 3 + 24))
+            hexbytes(0) = Hex(metafile((datcount2) + 0 + 24))
+            hexbytes(1) = Hex(metafile((datcount2) + 1 + 24))
+            hexbytes(2) = Hex(metafile((datcount2) + 2 + 24))
+            hexbytes(3) = Hex(metafile((datcount2) + 3 + 24))
 
 
             For int1 = 0 To 3
-                If Len(poopers2(int1)) < 2 Then
-                    poopers2(int1) = ("0") + poopers2(int1)
+                If Len(hexbytes(int1)) < 2 Then
+                    hexbytes(int1) = ("0") + hexbytes(int1)
                 End If
             Next
 
 
-            even3 = Convert.ToInt64(((poopers2(3) + poopers2(2) + poopers2(1) + poopers2(0))), 16)
+            even3 = Convert.ToInt64(((hexbytes(3) + hexbytes(2) + hexbytes(1) + hexbytes(0))), 16)
             even3 = even3 + 32
 
 
